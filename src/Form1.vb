@@ -2278,6 +2278,10 @@ Public Class Form1
         End Try
 
     End Function
+    ' 当日投票システムからの送信要求（Remoting のスレッドで呼ばれる）：手動送信と同じ処理をフォームのスレッドで行う
+    Private Sub SendFromCalvoLin()
+        Me.BeginInvoke(New EventHandler(AddressOf 手動送信ToolStripMenuItem_Click), 手動送信ToolStripMenuItem, EventArgs.Empty)
+    End Sub
     Private Sub VPN再接続()
         Dim Dircmd As String = System.IO.Path.Combine(System.Windows.Forms.Application.StartupPath, "VPNリトライ.bat")
         If System.IO.File.Exists(Dircmd) = True Then

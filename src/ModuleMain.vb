@@ -622,8 +622,7 @@ Module ModuleMain
         ' One file per start date: the short date with "/" removed, so a yyyy/MM/dd system format
         ' gives a name ending in yyyyMMdd.txt. Other separators stay in the name. The date is
         ' fixed at startup, so a run past midnight keeps writing the same file.
-        logFileName = myWorkPlace & "\SyncroClientLog" & executDay.ToShortDateString() & ".txt"
-        logFileName = logFileName.Replace("/", "")
+        logFileName = myWorkPlace & "\SyncroClientLog" & executDay.ToShortDateString().Replace("/", "") & ".txt"
         ' The file is only created here so that it exists. It is closed at once, and logput writes
         ' to it.
         If File.Exists(logFileName) Then 'ファイルある
