@@ -1,18 +1,31 @@
 Imports System.IO
 
 Public Class DialogTests
-    <Fact> Public Sub DlgSet_OkSavesEveryField_AndAnEmptySendAddressIsRefused()
+    <Fact> Public Sub DlgSet_OkSavesEveryField_AndRefusesWhenBusyOrASendAddressIsEmpty_CancelAsksFirst()
         Prepare("settings")
         Dim file = config.FilePath
         Dim before = IO.File.ReadAllText(file)
+        bBusyFlag = True
+        Ui(Sub()
+               SynchroClient.My.MyProject.Forms.DlgSet.Show()
+               SynchroClient.My.MyProject.Forms.DlgSet.OK_Button.PerformClick()
+           End Sub)
+        bBusyFlag = False
+        Assert.Equal(before, IO.File.ReadAllText(file))
         Ui(Sub()
                Dim d = SynchroClient.My.MyProject.Forms.DlgSet
-               d.Show()
                d.TxtAdrSend.Text = ""
                d.OK_Button.PerformClick()
            End Sub)
-        Assert.Contains("送信先アドレスが未入力です！", Messages)
+        Assert.Equal({"送信先アドレスが未入力です！"}, Messages)
         Assert.Equal(before, IO.File.ReadAllText(file))
+        Answer = DialogResult.No
+        Assert.True(Ui(Function()
+                           SynchroClient.My.MyProject.Forms.DlgSet.Cancel_Button.PerformClick()
+                           Return SynchroClient.My.MyProject.Forms.DlgSet.Visible
+                       End Function))
+        Answer = DialogResult.OK
+        Assert.Equal("設定をキャンセルしますか？", Messages.Last())
         Ui(Sub()
                Dim d = SynchroClient.My.MyProject.Forms.DlgSet
                d.cmbNetworkAdapter.SelectedIndex = 1
