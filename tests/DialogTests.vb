@@ -74,6 +74,6 @@ Public Class DialogTests
         Assert.False(bSystemEndFlg)
         Assert.Equal(good, config.AppSettings.Settings("SolrorenConfig").Value)
         Assert.Equal({"001", "3", "zip0634", Date.Today.ToString("yyyy/MM/dd")}, {TouhyokuCode, CStr(TouhyokuCodeKeta), ZipPassword, strVotingDay})
-        Ui(Sub() SynchroClient.My.MyProject.Forms.DlgSet.Close())
+        Ui(Sub() SynchroClient.My.MyProject.Forms.DlgSet.Cancel_Button.PerformClick())
     End Sub
 End Class
