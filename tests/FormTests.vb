@@ -41,7 +41,7 @@ Public Class FormTests
         Dim f = Form1()
         File.WriteAllLines(Path.Combine(WorkDir, "0019999.csv"), {CsvRow(1007, "1", "受信", Date.Now)})
         Assert.True(f.Zip圧縮(WorkDir & "\0019999.csv", Path.Combine(FtpFolder("rcv"), "0019999.zip"), ZipPassword))
-        File.Copy(Path.Combine(FtpFolder("rcv"), "0019999.zip"), Path.Combine(FtpFolder("rcv"), "0029999.zip"))
+        File.Copy(Path.Combine(FtpFolder("rcv"), "0019999.zip"), Path.Combine(FtpFolder("rcv"), "0009999.zip"))
         File.Delete(Path.Combine(WorkDir, "0019999.csv"))
         Tick(f)
         Assert.True(WaitFor(AddressOf Received), LogText())
@@ -53,7 +53,7 @@ Public Class FormTests
         End Using
         Assert.True(File.Exists(Path.Combine(WorkDir, "csvbackup", Path.GetFileNameWithoutExtension(sent) & ".csv")))
         Assert.Equal(0, Query("SELECT * FROM 投票情報 WHERE 送信日時 IS NULL OR 変更日時 > 送信日時;").Rows.Count)
-        Assert.Equal({"0029999.zip"}, Directory.GetFiles(FtpFolder("rcv")).Select(Function(n) Path.GetFileName(n)))
+        Assert.Equal({"0009999.zip"}, Directory.GetFiles(FtpFolder("rcv")).Select(Function(n) Path.GetFileName(n)))
         Assert.True(File.Exists(Path.Combine(FtpFolder("rcv/backup"), "0019999.zip")))
         Assert.Equal("受信", Query("SELECT 投票場所 FROM 投票情報 WHERE 個人番号 = 1007;").Rows(0)(0))
         Assert.Empty(Directory.GetFiles(WorkDir, "*.zip"))
