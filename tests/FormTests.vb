@@ -55,7 +55,7 @@ Public Class FormTests
         Assert.Equal(0, Query("SELECT * FROM 投票情報 WHERE 送信日時 IS NULL OR 変更日時 > 送信日時;").Rows.Count)
         Assert.Equal({"0009999.zip"}, Directory.GetFiles(FtpFolder("rcv")).Select(Function(n) Path.GetFileName(n)))
         Assert.True(File.Exists(Path.Combine(FtpFolder("rcv/backup"), "0019999.zip")))
-        Assert.Equal("受信", Query("SELECT 投票場所 FROM 投票情報 WHERE 個人番号 = 1007;").Rows(0)(0))
+        Assert.Equal("受信", Query("SELECT 投票場所 FROM 投票情報 WHERE 個人番号 = @p0;", 1007).Rows(0)(0))
         Assert.Empty(Directory.GetFiles(WorkDir, "*.zip"))
     End Sub
 

@@ -18,7 +18,7 @@ Public Class MdbTests
         Dim f = Form1()
         CallPrivate(f, "送信データ取得")
         Assert.True(CallPrivate(f, "送信日時書込"))
-        Dim stamped = Query("SELECT 個人番号 FROM 投票情報 WHERE 送信日時 = #" & dtTxDateTime.ToString("yyyy/MM/dd HH:mm:ss") & "# ORDER BY 個人番号;")
+        Dim stamped = Query("SELECT 個人番号 FROM 投票情報 WHERE 送信日時 = @p0 ORDER BY 個人番号;", dtTxDateTime.ToString("yyyy-MM-dd HH:mm:ss"))
         Assert.Equal({1001L, 1002L, 1003L, 1006L}, stamped.Rows.Cast(Of DataRow).Select(Function(r) CLng(r(0))))
     End Sub
 
@@ -32,7 +32,7 @@ Public Class MdbTests
             CsvRow(1002, "1", "不整合", Date.Now),
             CsvRow(1003, "7", "後で変更", Date.Now.AddMinutes(-90))})
         Assert.True(CallPrivate(f, "当日投票ＭＤＢ更新"))
-        Dim place = Function(no As Integer) Query("SELECT 投票場所 FROM 投票情報 WHERE 個人番号 = " & no & ";").Rows(0)(0).ToString()
+        Dim place = Function(no As Integer) Query("SELECT 投票場所 FROM 投票情報 WHERE 個人番号 = @p0;", no).Rows(0)(0).ToString()
         Assert.Equal("更新", place(1004))
         Assert.Equal("追加", place(1007))
         Assert.Equal("第一投票所", place(1002))

@@ -92,14 +92,15 @@ Friend Module Site
         End Using
     End Function
 
-    Function Query(sql As String) As DataTable
-        Dim db As New clsOperateMDB
-        db.OpenConnection(MdbPath)
-        Try
-            Return db.GetData(sql, False)
-        Finally
-            db.Dispose()
-        End Try
+    Function Query(sql As String, ParamArray values As Object()) As DataTable
+        Using cn As New SqliteConnection("Data Source=" & MdbPath), cmd As New SqliteCommand(sql, cn), da As New SqliteDataAdapter(cmd)
+            For i = 0 To values.Length - 1
+                cmd.Parameters.AddWithValue("@p" & i, values(i))
+            Next
+            Dim t As New DataTable
+            da.Fill(t)
+            Return t
+        End Using
     End Function
 
     ' Writes the program's config (src/App.config with these settings) into dir and returns its path.

@@ -24,7 +24,7 @@ Public Class StartTests
     <Fact> Public Sub 執行日取得_TakesTheOnlyDayOrTheEarliestOfSeveral()
         Prepare("voting-day")
         Assert.Equal(Date.Today.ToString("yyyy/MM/dd"), strVotingDay)
-        Query("INSERT INTO 選挙情報 VALUES (2, #2026/1/5#), (3, #2027/2/1#);")
+        Query("INSERT INTO 選挙情報 VALUES (2, @p0), (3, @p1);", "2026-01-05 00:00:00", "2027-02-01 00:00:00")
         clsMDB = New clsOperateMDB
         clsMDB.OpenConnection(MdbPath)
         Assert.True(執行日取得())
