@@ -68,7 +68,7 @@ Public Class DialogTests
                     SynchroClient.My.MyProject.Forms.DlgSet.Show()
                     SynchroClient.My.MyProject.Forms.DlgSet.btnTerabbit.PerformClick()
                 End Sub)
-        Assert.True(WaitFor(Function() Ui(Function() Application.OpenForms.OfType(Of SynchroClient.DlgSetConfig).Any(Function(d) d.Visible))))
+        Assert.True(DialogShown(Of SynchroClient.DlgSetConfig)())
         Assert.False(register(good))
         Assert.True(WaitFor(Function() ZipPassword <> ""))
         Assert.False(bSystemEndFlg)

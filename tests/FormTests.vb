@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Net.Sockets
-Imports System.Threading
 Imports Ionic.Zip
 
 Public Class FormTests
@@ -64,7 +63,6 @@ Public Class FormTests
         Dim f = Form1()
         bBusyFlag = True
         Ui(Sub() f.手動送信ToolStripMenuItem.PerformClick())
-        Thread.Sleep(500)
         Assert.DoesNotContain("手動送信メニューが押されました。", LogText())
         bBusyFlag = False
         Ui(Sub() f.手動送信ToolStripMenuItem.PerformClick())
@@ -111,7 +109,7 @@ Public Class FormTests
         Environment.SetEnvironmentVariable("NETSH_LOG", netsh)
         ' 設定 → DlgSet with the adapter chosen → the connection check runs again
         UiLater(Sub() f.設定ToolStripMenuItem.PerformClick())
-        Assert.True(WaitFor(Function() Ui(Function() Application.OpenForms.OfType(Of SynchroClient.DlgSet).Any(Function(d) d.Visible))))
+        Assert.True(DialogShown(Of SynchroClient.DlgSet)())
         Ui(Sub()
                Dim d = SynchroClient.My.MyProject.Forms.DlgSet
                d.cmbNetworkAdapter.SelectedIndex = 1

@@ -8,10 +8,11 @@ Imports Mono.Data.Sqlite
 
 ''' <summary>
 ''' Test helpers. Tests run in the test host's own AppDomain (xunit.runner.json): at an AppDomain
-''' unload, Mono's WinForms finalizers can hang. One UI thread owns Form1's default instance, as Main's thread does. Prepare lays a
-''' fresh site: the stand-in MDB from stubs/mdb.sql, the voting-system config, the program's own
-''' config and FTP folders under run/ftp (served by stubs/env.sh), and reads them as Main does.
-''' Message boxes are answered with Answer, and their texts kept in Messages.
+''' unload, Mono's WinForms finalizers can hang. One UI thread owns Form1's default instance, as
+''' Main's thread does. Prepare lays a fresh site: the stand-in MDB from stubs/mdb.sql, the
+''' voting-system config, the program's own config and FTP folders under run/ftp (served by
+''' stubs/env.sh), and reads them as Main does. Message boxes are answered with Answer, and their
+''' texts kept in Messages.
 ''' </summary>
 Friend Module Site
     Public ReadOnly Bin As String = Path.GetDirectoryName(GetType(Site).Assembly.Location)
@@ -70,6 +71,11 @@ Friend Module Site
 
     Function Form1() As SynchroClient.Form1
         Return Ui(Function() SynchroClient.My.MyProject.Forms.Form1)
+    End Function
+
+    ' Waits until a dialog of type T, shown modally from the UI thread, is on screen.
+    Function DialogShown(Of T As Form)() As Boolean
+        Return WaitFor(Function() Ui(Function() Application.OpenForms.OfType(Of T).Any(Function(d) d.Visible)))
     End Function
 
     Function CallPrivate(target As Object, name As String) As Object
