@@ -33,6 +33,7 @@ Public Class Form1
         Dim hMenu As IntPtr = GetSystemMenu(Me.Handle, 0)
         RemoveMenu(hMenu, SC_CLOSE, 0)
         AddHandler timerBallon.Elapsed, AddressOf deleteBallon
+        timerBallon.SynchronizingObject = Me
         If UBound(tblNetworkAdapter) <= 0 Then
             '　有効ネットワークがある場合は続行,、なしならAPI GetAdapters関数Get列挙時に終了済
             Exit Sub

@@ -71,6 +71,23 @@ Public Class FormTests
         Assert.Contains("手動送信に成功しました。", LogText())
     End Sub
 
+    <Fact> Public Sub BalloonTimer_HidesTheBalloonOnTheFormsThread_WhichGoesOnAnswering()
+        LoadForm1("balloon")
+        Dim f = Form1()
+        Ui(Sub() f.手動送信ToolStripMenuItem.PerformClick())
+        Assert.True(WaitFor(AddressOf Received), LogText())
+        f.timerBallon.Interval = 100
+        Assert.True(WaitFor(Function() Not f.timerBallon.Enabled))
+        File.Delete(Directory.GetFiles(FtpFolder("send")).Single())
+        Dim visible As Boolean
+        UiLater(Sub()
+                    f.手動送信ToolStripMenuItem.PerformClick()
+                    visible = f.NotifyIcon1.Visible
+                End Sub)
+        Assert.True(WaitFor(Function() Directory.GetFiles(FtpFolder("send")).Length = 1), LogText())
+        Assert.True(visible)
+    End Sub
+
     <Fact> Public Sub RemoteRequest_FromTheVotingSystemStartsTheManualSend()
         LoadForm1("remote")
         Dim caller = Process.Start(New ProcessStartInfo("mono", "RemoteCaller.exe localhost") With {.WorkingDirectory = Bin, .UseShellExecute = False})
