@@ -95,7 +95,7 @@ Public Class DlgSet
                 config.AppSettings.Settings("NetworkSentaku").Value = "0"
                 ' Even when nothing is selected, the first real adapter from the table is stored,
                 ' while NetworkSentaku stays "0".
-                If UBound(tblNetworkName) >= 0 Then
+                If UBound(tblNetworkName) >= 1 Then
                     config.AppSettings.Settings("NetworkName").Value = tblNetworkName(1)
                     config.AppSettings.Settings("NetworkAdapter").Value = tblNetworkAdapter(1)
                     curNetworkAdapter = tblNetworkAdapter(1)

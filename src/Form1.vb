@@ -98,9 +98,11 @@ Public Class Form1
     End Sub
     Public Sub enableNetworkAdapter()
         Dim connected As Boolean = False
+        Dim waitLimit As DateTime = DateTime.Now.AddMilliseconds(intFtpRetryInterval)
         SwitchNetworkInterface(curNetworkName, True)
-        Do Until connected
+        Do Until connected Or DateTime.Now > waitLimit    '接続待ちはリトライ間隔まで（その後のPING失敗でリトライする）
             connected = getIPEnabledNetworkAdapter(curNetworkAdapter)
+            If Not connected Then System.Threading.Thread.Sleep(500)
         Loop
         System.Threading.Thread.Sleep(6000) ' pause 6 seconds to allow connection to server
     End Sub
@@ -283,6 +285,7 @@ Public Class Form1
         intFtpTxInterval = CInt(Val(strFtpTxInterval) * 60000)    '分
         strFtpRetryInterval = config.AppSettings.Settings.Item("RetryInterval").Value
         intFtpRetryInterval = CInt(Val(strFtpRetryInterval) * 1000)   '秒
+        intPingInterval = intFtpRetryInterval
         FtpUserName = config.AppSettings.Settings.Item("FtpUser").Value
         FtpPassword = config.AppSettings.Settings.Item("FtpPass").Value
     End Sub
@@ -546,12 +549,9 @@ Public Class Form1
                 Dim thread1 As New System.Threading.Thread(New System.Threading.ThreadStart(AddressOf ThreadFTP送信))
                 thread1.Start()
                 thread1.Join()
-                Dim thread2 As New System.Threading.Thread(New System.Threading.ThreadStart(AddressOf ThreadFTP受信))
-                thread2.Start()
-                If bRetFTP送信 = True Then  'FTP送信成功の場合
-                    If intSentaku > 0 Then
-                        SwitchNetworkInterface(curNetworkName, False)
-                    End If
+                If bRetFTP送信 = True Then  'FTP送信成功の場合（無線の断は受信スレッドの終わりで行う）
+                    Dim thread2 As New System.Threading.Thread(New System.Threading.ThreadStart(AddressOf ThreadFTP受信))
+                    thread2.Start()
                 ElseIf manualTxMode = True Then
                     manualTxMode = False
                     bBusyFlag = False
@@ -724,6 +724,9 @@ Public Class Form1
             End If
             clsMDB.Dispose()
             intSyori = ret
+        Else
+            FileClose(file_num)
+            clsMDB.Dispose()
         End If
 
         Return intSyori
@@ -837,6 +840,7 @@ Public Class Form1
         Dim ftpResponse As Net.FtpWebResponse = Nothing
         Dim bolReturn As Boolean = True
         Dim strFullPath As String = myWorkPlace & "\" & ZipFileName
+        Dim fs As System.IO.FileStream = Nothing
         Try
             ftpUri = New Uri("ftp://" & strAdrSend & "/" & ZipFileName)
             ftpRequest = System.Net.WebRequest.Create(ftpUri)
@@ -849,7 +853,7 @@ Public Class Form1
             Dim b() As Byte
             Dim bStream As System.IO.Stream = ftpRequest.GetRequestStream()
             'FileStreamの作成
-            Dim fs As New System.IO.FileStream( _
+            fs = New System.IO.FileStream( _
                 strFullPath, _
                 System.IO.FileMode.Open, _
                 System.IO.FileAccess.Read)
@@ -877,6 +881,12 @@ Public Class Form1
 
         Catch ex As Exception
             bolReturn = False
+            If fs IsNot Nothing Then
+                fs.Close()
+            End If
+            If ftpRequest IsNot Nothing Then
+                ftpRequest.Abort()
+            End If
             If ftpResponse IsNot Nothing Then
                 ftpResponse.Close()
             End If
@@ -892,8 +902,10 @@ Public Class Form1
         logput("FTP送信開始")
         Dim ret As Integer
         Dim bRet As Boolean
+        bRetFTP送信 = False
         ret = 送信データ取得()
         If ret = 0 Then       ' 送信対象データなし
+            bBusyFlag = False
             Cursor.Current = System.Windows.Forms.Cursors.Default
             logput("FTP送信: 送信データなし")
             Exit Sub
@@ -905,6 +917,7 @@ Public Class Form1
         strZIPFileName = myWorkPlace & "\" & ZipFileName
         bRet = Zip圧縮(strCSVFileName, strZIPFileName, ZipPassword)
         If bRet = False Then
+            bBusyFlag = False
             Cursor.Current = System.Windows.Forms.Cursors.Default
             Exit Sub
         End If
@@ -1376,7 +1389,7 @@ Public Class Form1
         Dim rowsAffected As Integer
         Dim strMsg As String
         Dim strSys投票状態 As Integer
-        Dim sr As StreamReader
+        Dim sr As StreamReader = Nothing
         Dim txtline As String
         Dim strArray() As String
         Dim cnsDB As clsOperateMDB = Nothing
@@ -1409,15 +1422,19 @@ Public Class Form1
                 txtline = sr.ReadLine()
                 ReDim strArray(-1)
                 strArray = txtline.Split(","c)
+                Command.Parameters.Clear()
                 'すでに送信日時が書かれている個人番号のみ比較対象にする
-                MySql = "SELECT 投票状態, 送信日時, 変更日時 FROM 投票情報 WHERE 個人番号 = " & strArray(0)
-                MySql = MySql & " AND 名簿区分 = '" & strArray(1) & "'"
-                MySql = MySql & " AND 執行日 = #" & strArray(2) & "#"
-                MySql = MySql & " AND 選挙ID = " & strArray(3)
-                MySql = MySql & " AND 処理ID = " & strArray(4)
+                MySql = "SELECT 投票状態, 送信日時, 変更日時 FROM 投票情報 WHERE 個人番号 = " & AddSqlParameter(Command, strArray(0))
+                MySql = MySql & " AND 名簿区分 = " & AddSqlParameter(Command, strArray(1))
+                MySql = MySql & " AND 執行日 = " & AddSqlParameter(Command, CDate(strArray(2)))
+                MySql = MySql & " AND 選挙ID = " & AddSqlParameter(Command, strArray(3))
+                MySql = MySql & " AND 処理ID = " & AddSqlParameter(Command, strArray(4))
                 ' 取消日時があって同じ日なら更新する
                 MySql = MySql & " AND (取消日時 IS NULL OR Format(取消日時,""yyyy/mm/dd"") = #" & strCurrentDate & "#);"
-                mDataTable = cnsDB.GetData(MySql, False)
+                Command.CommandText = MySql
+                mDataTable = New DataTable
+                Dim oleDta As New OleDbDataAdapter(Command)
+                oleDta.Fill(mDataTable)
 
                 ' 個人番号、名簿区分、執行日、選挙ID、処理IDの一致する投票情報レコードは1件なはず。
                 ' 行が見つかった場合
@@ -1492,7 +1509,7 @@ Public Class Form1
                     End Select
                     Dim stCsvSend送信日時 = mDataTable.Rows(0).Item("送信日時").ToString
                     Dim stCsvChg変更日時 = mDataTable.Rows(0).Item("変更日時").ToString
-                    dateSystem = DateTime.Parse(stCsvSend送信日時)
+                    dateSystem = If(stCsvSend送信日時.Length > 0, DateTime.Parse(stCsvSend送信日時), New DateTime)
                     datUnused = New DateTime
 
                     If stCsvChg変更日時.Length > 0 Then
@@ -1509,298 +1526,299 @@ Public Class Form1
                                     Continue Do   'レコードの変更日時がCSVの送信日時より新しい場合は更新しない
                                 End If
                             End If
+                            Command.Parameters.Clear()
                             MySql = "UPDATE 投票情報 SET"
                             If strArray(4).Length > 0 Then
-                                MySql = MySql & " 処理ID = " & strArray(4) & ","
+                                MySql = MySql & " 処理ID = " & AddSqlParameter(Command, strArray(4)) & ","
                             Else
                                 MySql = MySql & " 処理ID = NULL,"
                             End If
                             If strArray(5).Length > 0 Then
-                                MySql = MySql & " 取消日時 = #" & strArray(5) & "#,"
+                                MySql = MySql & " 取消日時 = " & AddSqlParameter(Command, CDate(strArray(5))) & ","
                             Else
                                 MySql = MySql & " 取消日時 = NULL,"
                             End If
                             If strArray(6).Length > 0 Then
-                                MySql = MySql & " 受付区分 = '" & strArray(6) & "',"
+                                MySql = MySql & " 受付区分 = " & AddSqlParameter(Command, strArray(6)) & ","
                             Else
                                 MySql = MySql & " 受付区分 = NULL,"
                             End If
                             If strArray(7).Length > 0 Then
-                                MySql = MySql & " 投票状態 = '" & strArray(7) & "',"
+                                MySql = MySql & " 投票状態 = " & AddSqlParameter(Command, strArray(7)) & ","
                             Else
                                 MySql = MySql & " 投票状態 = NULL,"
                             End If
                             If strArray(8).Length > 0 Then
-                                MySql = MySql & " 投票事由 = '" & strArray(8) & "',"
+                                MySql = MySql & " 投票事由 = " & AddSqlParameter(Command, strArray(8)) & ","
                             Else
                                 MySql = MySql & " 投票事由 = NULL,"
                             End If
                             If strArray(9).Length > 0 Then
-                                MySql = MySql & " 名簿対照処理日時 = #" & strArray(9) & "#,"
+                                MySql = MySql & " 名簿対照処理日時 = " & AddSqlParameter(Command, CDate(strArray(9))) & ","
                             Else
                                 MySql = MySql & " 名簿対照処理日時 = NULL,"
                             End If
                             If strArray(10).Length > 0 Then
-                                MySql = MySql & " 名簿対照処理端末 = '" & strArray(10) & "',"
+                                MySql = MySql & " 名簿対照処理端末 = " & AddSqlParameter(Command, strArray(10)) & ","
                             Else
                                 MySql = MySql & " 名簿対照処理端末 = NULL,"
                             End If
 
                             If strArray(11).Length > 0 Then
-                                MySql = MySql & " 投票日 = #" & strArray(11) & "#,"
+                                MySql = MySql & " 投票日 = " & AddSqlParameter(Command, CDate(strArray(11))) & ","
                             Else
                                 MySql = MySql & " 投票日 = NULL,"
                             End If
                             If strArray(12).Length > 0 Then
-                                MySql = MySql & " 投票方法 = '" & strArray(12) & "',"
+                                MySql = MySql & " 投票方法 = " & AddSqlParameter(Command, strArray(12)) & ","
                             Else
                                 MySql = MySql & " 投票方法 = NULL,"
                             End If
                             If strArray(13).Length > 0 Then
-                                MySql = MySql & " 投票結果 = '" & strArray(13) & "',"
+                                MySql = MySql & " 投票結果 = " & AddSqlParameter(Command, strArray(13)) & ","
                             Else
                                 MySql = MySql & " 投票結果 = NULL,"
                             End If
                             If strArray(14).Length > 0 Then
-                                MySql = MySql & " 投票場所 = '" & strArray(14) & "',"
+                                MySql = MySql & " 投票場所 = " & AddSqlParameter(Command, strArray(14)) & ","
                             Else
                                 MySql = MySql & " 投票場所 = NULL,"
                             End If
 
                             If strArray(15).Length > 0 Then
-                                MySql = MySql & " 投票処理日時 = #" & strArray(15) & "#,"
+                                MySql = MySql & " 投票処理日時 = " & AddSqlParameter(Command, CDate(strArray(15))) & ","
                             Else
                                 MySql = MySql & " 投票処理日時 = NULL,"
                             End If
                             If strArray(16).Length > 0 Then
-                                MySql = MySql & " 投票処理端末 = '" & strArray(16) & "',"
+                                MySql = MySql & " 投票処理端末 = " & AddSqlParameter(Command, strArray(16)) & ","
                             Else
                                 MySql = MySql & " 投票処理端末 = NULL,"
                             End If
 
                             If strArray(17).Length > 0 Then
-                                MySql = MySql & " 不在請求日 = #" & strArray(17) & "#,"
+                                MySql = MySql & " 不在請求日 = " & AddSqlParameter(Command, CDate(strArray(17))) & ","
                             Else
                                 MySql = MySql & " 不在請求日 = NULL,"
                             End If
                             If strArray(18).Length > 0 Then
-                                MySql = MySql & " 不在請求方法 = '" & strArray(18) & "',"
+                                MySql = MySql & " 不在請求方法 = " & AddSqlParameter(Command, strArray(18)) & ","
                             Else
                                 MySql = MySql & " 不在請求方法 = NULL,"
                             End If
 
                             If strArray(19).Length > 0 Then
-                                MySql = MySql & " 不在請求者区分 = '" & strArray(19) & "',"
+                                MySql = MySql & " 不在請求者区分 = " & AddSqlParameter(Command, strArray(19)) & ","
                             Else
                                 MySql = MySql & " 不在請求者区分 = NULL,"
                             End If
 
                             If strArray(20).Length > 0 Then
-                                MySql = MySql & " 不在交付日 = #" & strArray(20) & "#,"
+                                MySql = MySql & " 不在交付日 = " & AddSqlParameter(Command, CDate(strArray(20))) & ","
                             Else
                                 MySql = MySql & " 不在交付日 = NULL,"
                             End If
                             If strArray(21).Length > 0 Then
-                                MySql = MySql & " 不在交付方法 = '" & strArray(21) & "',"
+                                MySql = MySql & " 不在交付方法 = " & AddSqlParameter(Command, strArray(21)) & ","
                             Else
                                 MySql = MySql & " 不在交付方法 = NULL,"
                             End If
 
                             If strArray(22).Length > 0 Then
-                                MySql = MySql & " 不在交付場所 = '" & strArray(22) & "',"
+                                MySql = MySql & " 不在交付場所 = " & AddSqlParameter(Command, strArray(22)) & ","
                             Else
                                 MySql = MySql & " 不在交付場所 = NULL,"
                             End If
                             If strArray(23).Length > 0 Then
-                                MySql = MySql & " 不在交付処理日時 = #" & strArray(23) & "#,"
+                                MySql = MySql & " 不在交付処理日時 = " & AddSqlParameter(Command, CDate(strArray(23))) & ","
                             Else
                                 MySql = MySql & " 不在交付処理日時 = NULL,"
                             End If
 
                             If strArray(24).Length > 0 Then
-                                MySql = MySql & " 不在交付処理端末 = '" & strArray(24) & "',"
+                                MySql = MySql & " 不在交付処理端末 = " & AddSqlParameter(Command, strArray(24)) & ","
                             Else
                                 MySql = MySql & " 不在交付処理端末 = NULL,"
                             End If
 
                             If strArray(25).Length > 0 Then
-                                MySql = MySql & " 不在受理日 = #" & strArray(25) & "#,"
+                                MySql = MySql & " 不在受理日 = " & AddSqlParameter(Command, CDate(strArray(25))) & ","
                             Else
                                 MySql = MySql & " 不在受理日 = NULL,"
                             End If
                             If strArray(26).Length > 0 Then
-                                MySql = MySql & " 不在受理方法 = '" & strArray(26) & "',"
+                                MySql = MySql & " 不在受理方法 = " & AddSqlParameter(Command, strArray(26)) & ","
                             Else
                                 MySql = MySql & " 不在受理方法 = NULL,"
                             End If
 
                             If strArray(27).Length > 0 Then
-                                MySql = MySql & " 不在受理結果 = '" & strArray(27) & "',"
+                                MySql = MySql & " 不在受理結果 = " & AddSqlParameter(Command, strArray(27)) & ","
                             Else
                                 MySql = MySql & " 不在受理結果 = NULL,"
                             End If
 
                             If strArray(28).Length > 0 Then
-                                MySql = MySql & " 不在受理場所 = '" & strArray(28) & "',"
+                                MySql = MySql & " 不在受理場所 = " & AddSqlParameter(Command, strArray(28)) & ","
                             Else
                                 MySql = MySql & " 不在受理場所 = NULL,"
                             End If
 
                             If strArray(29).Length > 0 Then
-                                MySql = MySql & " 不在受理処理日時 = #" & strArray(29) & "#,"
+                                MySql = MySql & " 不在受理処理日時 = " & AddSqlParameter(Command, CDate(strArray(29))) & ","
                             Else
                                 MySql = MySql & " 不在受理処理日時 = NULL,"
                             End If
 
                             If strArray(30).Length > 0 Then
-                                MySql = MySql & " 不在受理処理端末 = '" & strArray(30) & "',"
+                                MySql = MySql & " 不在受理処理端末 = " & AddSqlParameter(Command, strArray(30)) & ","
                             Else
                                 MySql = MySql & " 不在受理処理端末 = NULL,"
                             End If
 
                             If strArray(31).Length > 0 Then
-                                MySql = MySql & " 不在証明書発行 = " & strArray(31) & ","
+                                MySql = MySql & " 不在証明書発行 = " & AddSqlParameter(Command, strArray(31)) & ","
                             Else
                                 MySql = MySql & " 不在証明書発行 = NULL,"
                             End If
                             If strArray(32).Length > 0 Then
-                                MySql = MySql & " 投票立会人１ = '" & strArray(32) & "',"
+                                MySql = MySql & " 投票立会人１ = " & AddSqlParameter(Command, strArray(32)) & ","
                             Else
                                 MySql = MySql & " 投票立会人１ = NULL,"
                             End If
                             If strArray(33).Length > 0 Then
-                                MySql = MySql & " 投票立会人２ = '" & strArray(33) & "',"
+                                MySql = MySql & " 投票立会人２ = " & AddSqlParameter(Command, strArray(33)) & ","
                             Else
                                 MySql = MySql & " 投票立会人２ = NULL,"
                             End If
                             If strArray(34).Length > 0 Then
-                                MySql = MySql & " 代理事由 = '" & strArray(34) & "',"
+                                MySql = MySql & " 代理事由 = " & AddSqlParameter(Command, strArray(34)) & ","
                             Else
                                 MySql = MySql & " 代理事由 = NULL,"
                             End If
                             If strArray(35).Length > 0 Then
-                                MySql = MySql & " 代理補助者氏名１ = '" & strArray(35) & "',"
+                                MySql = MySql & " 代理補助者氏名１ = " & AddSqlParameter(Command, strArray(35)) & ","
                             Else
                                 MySql = MySql & " 代理補助者氏名１ = NULL,"
                             End If
                             If strArray(36).Length > 0 Then
-                                MySql = MySql & " 代理補助者氏名２ = '" & strArray(36) & "',"
+                                MySql = MySql & " 代理補助者氏名２ = " & AddSqlParameter(Command, strArray(36)) & ","
                             Else
                                 MySql = MySql & " 代理補助者氏名２ = NULL,"
                             End If
                             If strArray(37).Length > 0 Then
-                                MySql = MySql & " 返票事由 = '" & strArray(37) & "',"
+                                MySql = MySql & " 返票事由 = " & AddSqlParameter(Command, strArray(37)) & ","
                             Else
                                 MySql = MySql & " 返票事由 = NULL,"
                             End If
                             If strArray(38).Length > 0 Then
-                                MySql = MySql & " 返票受付日 = #" & strArray(38) & "#,"
+                                MySql = MySql & " 返票受付日 = " & AddSqlParameter(Command, CDate(strArray(38))) & ","
                             Else
                                 MySql = MySql & " 返票受付日 = NULL,"
                             End If
                             If strArray(39).Length > 0 Then
-                                MySql = MySql & " 返票受付場所 = '" & strArray(39) & "',"
+                                MySql = MySql & " 返票受付場所 = " & AddSqlParameter(Command, strArray(39)) & ","
                             Else
                                 MySql = MySql & " 返票受付場所 = NULL,"
                             End If
                             If strArray(40).Length > 0 Then
-                                MySql = MySql & " 返票受付処理日時 = #" & strArray(40) & "#,"
+                                MySql = MySql & " 返票受付処理日時 = " & AddSqlParameter(Command, CDate(strArray(40))) & ","
                             Else
                                 MySql = MySql & " 返票受付処理日時 = NULL,"
                             End If
                             If strArray(41).Length > 0 Then
-                                MySql = MySql & " 返票受付処理端末 = '" & strArray(41) & "',"
+                                MySql = MySql & " 返票受付処理端末 = " & AddSqlParameter(Command, strArray(41)) & ","
                             Else
                                 MySql = MySql & " 返票受付処理端末 = NULL,"
                             End If
                             If strArray(42).Length > 0 Then
-                                MySql = MySql & " 拒否理由 = '" & strArray(42) & "',"
+                                MySql = MySql & " 拒否理由 = " & AddSqlParameter(Command, strArray(42)) & ","
                             Else
                                 MySql = MySql & " 拒否理由 = NULL,"
                             End If
                             If strArray(43).Length > 0 Then
-                                MySql = MySql & " 不在施設番号 = '" & strArray(43) & "',"
+                                MySql = MySql & " 不在施設番号 = " & AddSqlParameter(Command, strArray(43)) & ","
                             Else
                                 MySql = MySql & " 不在施設番号 = NULL,"
                             End If
 
                             If strArray(44).Length > 0 Then
-                                MySql = MySql & " 不在交付一括処理ID = " & strArray(44) & ","
+                                MySql = MySql & " 不在交付一括処理ID = " & AddSqlParameter(Command, strArray(44)) & ","
                             Else
                                 MySql = MySql & " 不在交付一括処理ID = NULL,"
                             End If
                             If strArray(45).Length > 0 Then
-                                MySql = MySql & " 不在受理一括処理ID = " & strArray(45) & ","
+                                MySql = MySql & " 不在受理一括処理ID = " & AddSqlParameter(Command, strArray(45)) & ","
                             Else
                                 MySql = MySql & " 不在受理一括処理ID = NULL,"
                             End If
                             If strArray(46).Length > 0 Then
-                                MySql = MySql & " 不在返票一括処理ID = " & strArray(46) & ","
+                                MySql = MySql & " 不在返票一括処理ID = " & AddSqlParameter(Command, strArray(46)) & ","
                             Else
                                 MySql = MySql & " 不在返票一括処理ID = NULL,"
                             End If
                             If strArray(47).Length > 0 Then '20151118変更
-                                MySql = MySql & " カウンタ = " & strArray(47) & ","
+                                MySql = MySql & " カウンタ = " & AddSqlParameter(Command, strArray(47)) & ","
                             Else
                                 MySql = MySql & " カウンタ = NULL,"
                             End If
 
 
                             If strArray(48).Length > 0 Then
-                                MySql = MySql & " 滞在地転送先郵便番号 = '" & strArray(48) & "',"
+                                MySql = MySql & " 滞在地転送先郵便番号 = " & AddSqlParameter(Command, strArray(48)) & ","
                             Else
                                 MySql = MySql & " 滞在地転送先郵便番号 = NULL,"
                             End If
                             If strArray(49).Length > 0 Then
-                                MySql = MySql & " 滞在地転送先住所１ = '" & strArray(49) & "',"
+                                MySql = MySql & " 滞在地転送先住所１ = " & AddSqlParameter(Command, strArray(49)) & ","
                             Else
                                 MySql = MySql & " 滞在地転送先住所１ = NULL,"
                             End If
                             If strArray(50).Length > 0 Then
-                                MySql = MySql & " 滞在地転送先住所２ = '" & strArray(50) & "',"
+                                MySql = MySql & " 滞在地転送先住所２ = " & AddSqlParameter(Command, strArray(50)) & ","
                             Else
                                 MySql = MySql & " 滞在地転送先住所２ = NULL,"
                             End If
                             If strArray(51).Length > 0 Then
-                                MySql = MySql & " UpdateTime = #" & strArray(51) & "#,"
+                                MySql = MySql & " UpdateTime = " & AddSqlParameter(Command, CDate(strArray(51))) & ","
                             Else
                                 MySql = MySql & " UpdateTime = NULL,"
                             End If
                             If strArray(52).Length > 0 Then
-                                MySql = MySql & " UpdateUser = '" & strArray(52) & "',"
+                                MySql = MySql & " UpdateUser = " & AddSqlParameter(Command, strArray(52)) & ","
                             Else
                                 MySql = MySql & " UpdateUser = NULL,"
                             End If
 
                             If strArray(53).Length > 0 Then
-                                MySql = MySql & " 送信日時 = #" & strArray(53) & "#,"
+                                MySql = MySql & " 送信日時 = " & AddSqlParameter(Command, CDate(strArray(53))) & ","
                             Else
                                 MySql = MySql & " 送信日時 = NULL,"
                             End If
 
                             If strArray(54).Length > 0 Then
-                                MySql = MySql & " 変更日時 = #" & strArray(54) & "#,"
+                                MySql = MySql & " 変更日時 = " & AddSqlParameter(Command, CDate(strArray(54))) & ","
                             Else
                                 MySql = MySql & " 変更日時 = NULL,"
                             End If
                             If strArray(55).Length > 0 Then
-                                MySql = MySql & " 発表日時 = #" & strArray(55) & "#,"
+                                MySql = MySql & " 発表日時 = " & AddSqlParameter(Command, CDate(strArray(55))) & ","
                             Else
                                 MySql = MySql & " 発表日時 = NULL,"
                             End If
                             If strArray(56).Length > 0 Then
-                                MySql = MySql & " 発表送信日時 = #" & strArray(56) & "#,"
+                                MySql = MySql & " 発表送信日時 = " & AddSqlParameter(Command, CDate(strArray(56))) & ","
                             Else
                                 MySql = MySql & " 発表送信日時 = NULL,"
                             End If
 
-                            MySql = MySql & " バーコード = '" & strArray(57) & "'"
+                            MySql = MySql & " バーコード = " & AddSqlParameter(Command, strArray(57))
 
-                            MySql = MySql & " WHERE 個人番号 = " & strArray(0)
-                            MySql = MySql & " AND 名簿区分 = '" & strArray(1) & "'"
-                            MySql = MySql & " AND 執行日 = #" & strArray(2) & "#"
-                            MySql = MySql & " AND 選挙ID = " & strArray(3)
-                            MySql = MySql & " AND 処理ID = " & strArray(4)
+                            MySql = MySql & " WHERE 個人番号 = " & AddSqlParameter(Command, strArray(0))
+                            MySql = MySql & " AND 名簿区分 = " & AddSqlParameter(Command, strArray(1))
+                            MySql = MySql & " AND 執行日 = " & AddSqlParameter(Command, CDate(strArray(2)))
+                            MySql = MySql & " AND 選挙ID = " & AddSqlParameter(Command, strArray(3))
+                            MySql = MySql & " AND 処理ID = " & AddSqlParameter(Command, strArray(4))
                             ' 取消日時が同じ日なら更新する
                             MySql = MySql & " AND (取消日時 IS NULL OR Format(取消日時,""yyyy/mm/dd"") = #" & strCurrentDate & "#);"
                             Command.CommandText = MySql
@@ -1809,6 +1827,7 @@ Public Class Form1
 
                 Else
                     '上記クエリーで投票情報無しなら新規登録する
+                    Command.Parameters.Clear()
                     MySql = "INSERT INTO 投票情報"
                     MySql = MySql & " (個人番号,名簿区分,執行日,選挙ID,"
 
@@ -1828,302 +1847,301 @@ Public Class Form1
                     MySql = MySql & "発表送信日時,バーコード) "
 
                     MySql = MySql & " VALUES ("
-                    MySql = MySql & strArray(0) & ","
-                    MySql = MySql & "'" & strArray(1) & "',"
-                    MySql = MySql & "#" & strArray(2) & "#,"
-                    MySql = MySql & strArray(3) & ","
-                    MySql = MySql & strArray(4) & ","
+                    MySql = MySql & AddSqlParameter(Command, strArray(0)) & ","
+                    MySql = MySql & AddSqlParameter(Command, strArray(1)) & ","
+                    MySql = MySql & AddSqlParameter(Command, CDate(strArray(2))) & ","
+                    MySql = MySql & AddSqlParameter(Command, strArray(3)) & ","
+                    MySql = MySql & AddSqlParameter(Command, strArray(4)) & ","
 
                     If strArray(5).Length > 0 Then
-                        MySql = MySql & "#" & strArray(5) & "#,"
+                        MySql = MySql & AddSqlParameter(Command, CDate(strArray(5))) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
                     If strArray(6).Length > 0 Then
-                        MySql = MySql & "'" & strArray(6) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(6)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(7).Length > 0 Then
-                        MySql = MySql & "'" & strArray(7) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(7)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(8).Length > 0 Then
-                        MySql = MySql & "'" & strArray(8) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(8)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
                     If strArray(9).Length > 0 Then
-                        MySql = MySql & "#" & strArray(9) & "#,"
+                        MySql = MySql & AddSqlParameter(Command, CDate(strArray(9))) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(10).Length > 0 Then
-                        MySql = MySql & "'" & strArray(10) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(10)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
                     If strArray(11).Length > 0 Then
-                        MySql = MySql & "#" & strArray(11) & "#,"
+                        MySql = MySql & AddSqlParameter(Command, CDate(strArray(11))) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(12).Length > 0 Then
-                        MySql = MySql & "'" & strArray(12) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(12)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
                     If strArray(13).Length > 0 Then
-                        MySql = MySql & "'" & strArray(13) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(13)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(14).Length > 0 Then
-                        MySql = MySql & "'" & strArray(14) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(14)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(15).Length > 0 Then
-                        MySql = MySql & "#" & strArray(15) & "#,"
+                        MySql = MySql & AddSqlParameter(Command, CDate(strArray(15))) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(16).Length > 0 Then
-                        MySql = MySql & "'" & strArray(16) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(16)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
 
                     If strArray(17).Length > 0 Then
-                        MySql = MySql & "#" & strArray(17) & "#,"
+                        MySql = MySql & AddSqlParameter(Command, CDate(strArray(17))) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(18).Length > 0 Then
-                        MySql = MySql & "'" & strArray(18) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(18)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
                     If strArray(19).Length > 0 Then
-                        MySql = MySql & "'" & strArray(19) & "',"    '不在請求者区分
+                        MySql = MySql & AddSqlParameter(Command, strArray(19)) & ","    '不在請求者区分
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
                     If strArray(20).Length > 0 Then
-                        MySql = MySql & "#" & strArray(20) & "#,"
+                        MySql = MySql & AddSqlParameter(Command, CDate(strArray(20))) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(21).Length > 0 Then
-                        MySql = MySql & "'" & strArray(21) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(21)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
                     If strArray(22).Length > 0 Then
-                        MySql = MySql & "'" & strArray(22) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(22)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(23).Length > 0 Then
-                        MySql = MySql & "#" & strArray(23) & "#,"
+                        MySql = MySql & AddSqlParameter(Command, CDate(strArray(23))) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
                     If strArray(24).Length > 0 Then
-                        MySql = MySql & "'" & strArray(24) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(24)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
                     If strArray(25).Length > 0 Then
-                        MySql = MySql & "#" & strArray(25) & "#,"
+                        MySql = MySql & AddSqlParameter(Command, CDate(strArray(25))) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(26).Length > 0 Then
-                        MySql = MySql & "'" & strArray(26) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(26)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
                     If strArray(27).Length > 0 Then
-                        MySql = MySql & "'" & strArray(27) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(27)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
                     If strArray(28).Length > 0 Then
-                        MySql = MySql & "'" & strArray(28) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(28)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
                     If strArray(29).Length > 0 Then
-                        MySql = MySql & "#" & strArray(29) & "#,"
+                        MySql = MySql & AddSqlParameter(Command, CDate(strArray(29))) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
                     If strArray(30).Length > 0 Then
-                        MySql = MySql & "'" & strArray(30) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(30)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
                     If strArray(31).Length > 0 Then
-                        MySql = MySql & "'" & strArray(31) & "',"    '不在証明書発行
+                        MySql = MySql & AddSqlParameter(Command, strArray(31)) & ","    '不在証明書発行
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(32).Length > 0 Then
-                        MySql = MySql & "'" & strArray(32) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(32)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(33).Length > 0 Then
-                        MySql = MySql & "'" & strArray(33) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(33)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(34).Length > 0 Then
-                        MySql = MySql & "'" & strArray(34) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(34)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(35).Length > 0 Then
-                        MySql = MySql & "'" & strArray(35) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(35)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
                     If strArray(36).Length > 0 Then
-                        MySql = MySql & "'" & strArray(36) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(36)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
                     '返票受付処理
                     If strArray(37).Length > 0 Then
-                        MySql = MySql & "'" & strArray(37) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(37)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(38).Length > 0 Then
-                        MySql = MySql & "#" & strArray(38) & "#,"
+                        MySql = MySql & AddSqlParameter(Command, CDate(strArray(38))) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(39).Length > 0 Then
-                        MySql = MySql & "'" & strArray(39) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(39)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
                     If strArray(40).Length > 0 Then
-                        MySql = MySql & "#" & strArray(40) & "#,"
+                        MySql = MySql & AddSqlParameter(Command, CDate(strArray(40))) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(41).Length > 0 Then
-                        MySql = MySql & "'" & strArray(41) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(41)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(42).Length > 0 Then
-                        MySql = MySql & "'" & strArray(42) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(42)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(43).Length > 0 Then
-                        MySql = MySql & "'" & strArray(43) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(43)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
                     If strArray(44).Length > 0 Then
-                        MySql = MySql & strArray(44) & ","
+                        MySql = MySql & AddSqlParameter(Command, strArray(44)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(45).Length > 0 Then
-                        MySql = MySql & strArray(45) & ","
+                        MySql = MySql & AddSqlParameter(Command, strArray(45)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
                     If strArray(46).Length > 0 Then
-                        MySql = MySql & strArray(46) & ","
+                        MySql = MySql & AddSqlParameter(Command, strArray(46)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(47).Length > 0 Then
-                        MySql = MySql & strArray(47) & ","
+                        MySql = MySql & AddSqlParameter(Command, strArray(47)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(48).Length > 0 Then
-                        MySql = MySql & "'" & strArray(48) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(48)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(49).Length > 0 Then
-                        MySql = MySql & "'" & strArray(49) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(49)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(50).Length > 0 Then
-                        MySql = MySql & "'" & strArray(50) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(50)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(51).Length > 0 Then
-                        MySql = MySql & "#" & strArray(51) & "#,"
+                        MySql = MySql & AddSqlParameter(Command, CDate(strArray(51))) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(52).Length > 0 Then
-                        MySql = MySql & "'" & strArray(52) & "',"
+                        MySql = MySql & AddSqlParameter(Command, strArray(52)) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
                     If strArray(53).Length > 0 Then
-                        MySql = MySql & "#" & strArray(53) & "#,"
+                        MySql = MySql & AddSqlParameter(Command, CDate(strArray(53))) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(54).Length > 0 Then
-                        MySql = MySql & "#" & strArray(54) & "#,"
+                        MySql = MySql & AddSqlParameter(Command, CDate(strArray(54))) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(55).Length > 0 Then
-                        MySql = MySql & "#" & strArray(55) & "#,"
+                        MySql = MySql & AddSqlParameter(Command, CDate(strArray(55))) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
                     If strArray(56).Length > 0 Then
-                        MySql = MySql & "#" & strArray(56) & "#,"
+                        MySql = MySql & AddSqlParameter(Command, CDate(strArray(56))) & ","
                     Else
                         MySql = MySql & "NULL,"
                     End If
 
-                    MySql = MySql & "'" & strArray(57) & "');" 'バーコード
+                    MySql = MySql & AddSqlParameter(Command, strArray(57)) & ");" 'バーコード
                     Command.CommandText = MySql
                     rowsAffected = Command.ExecuteNonQuery()
                 End If
             Loop
-            sr.Close()
             bt = True
             If bolError Then
                 dispBaloonWindow("受信した投票情報に不整合な投票情報が含まれています。" & vbCrLf & "詳細はログを確認して下さい。", 2)
@@ -2135,6 +2153,9 @@ Public Class Form1
             logput(strMsg)
 
         Finally
+            If Not sr Is Nothing Then
+                sr.Close()
+            End If
             If Not cnsDB Is Nothing Then
                 cnsDB.CloseConnection()
             End If
@@ -2145,6 +2166,11 @@ Public Class Form1
 
 
         Return bt
+    End Function
+    ' 受信した値をパラメータとして Command に加え、SQL にはその位置に ? を置く
+    Private Function AddSqlParameter(ByVal Command As OleDbCommand, ByVal objValue As Object) As String
+        Command.Parameters.AddWithValue("?", objValue)
+        Return "?"
     End Function
     Private Function compareDateTime(ByVal pst送信日時 As String, ByVal pst変更日時 As String) As Integer
         Dim datTrip As DateTime
@@ -2260,8 +2286,11 @@ Public Class Form1
             System.Runtime.Remoting.Lifetime. _
                    LifetimeServices.LeaseTime = System.TimeSpan.Zero
 
-            '   HTTPのチャンネルを600番ポートで初期化する
-            Dim chanel As New HttpChannel(600)
+            '   HTTPのチャンネルを600番ポートで初期化する（当日投票システムは同じ端末から呼ぶので、自端末からの接続だけを受ける）
+            Dim chanelProps As New Hashtable
+            chanelProps("port") = 600
+            chanelProps("bindTo") = "127.0.0.1"
+            Dim chanel As New HttpChannel(chanelProps, Nothing, Nothing)
 
             '   チャンネルを登録する
             ChannelServices.RegisterChannel(chanel, False)

@@ -308,6 +308,7 @@ Module ModuleMain
                 strFtpRetryInterval = config.AppSettings.Settings("RetryInterval").Value
 
                 intFtpRetryInterval = CInt(Val(strFtpRetryInterval) * 1000)
+                intPingInterval = intFtpRetryInterval
 
                 'Ftp情報
                 FtpUserName = config.AppSettings.Settings("FtpUser").Value
@@ -524,15 +525,16 @@ Module ModuleMain
         psi.Verb = "RunAs"
         psi.WindowStyle = ProcessWindowStyle.Hidden
 
-        Dim p As New Process()
-        p.StartInfo = psi
-        p.Start()
-        p.WaitForExit()
-        ' A nonzero exit code from netsh is logged and reported as False.
-        If p.ExitCode <> 0 Then
-            logput("ネットワークアダプターの有効/無効切替えに失敗しました")
-            Return False
-        End If
+        Using p As New Process()
+            p.StartInfo = psi
+            p.Start()
+            p.WaitForExit()
+            ' A nonzero exit code from netsh is logged and reported as False.
+            If p.ExitCode <> 0 Then
+                logput("ネットワークアダプターの有効/無効切替えに失敗しました")
+                Return False
+            End If
+        End Using
         Return True
     End Function
 
@@ -570,7 +572,7 @@ Module ModuleMain
         '選挙情報から執行日を取得
         MySql = "SELECT 執行日 FROM 選挙情報;"
         mDataTable = clsMDB.GetData(MySql)
-        If mDataTable Is Nothing = False Then
+        If mDataTable Is Nothing = False AndAlso mDataTable.Rows.Count > 0 Then
             ' A single row is used as stored. Several rows are parsed and sorted ascending, and
             ' the earliest date is used, turned back into text with the current culture.
             If mDataTable.Rows.Count = 1 Then
@@ -588,7 +590,7 @@ Module ModuleMain
             End If
             Return True
         End If
-        ' False only when GetData returns Nothing.
+        ' False when GetData returns Nothing or 選挙情報 has no rows; strVotingDay is then left as it was.
         Return False
 
     End Function

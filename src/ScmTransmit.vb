@@ -62,6 +62,8 @@ Public Class ScmTransmit
                 Using requestStream As Stream = ftpTransmit.EndGetRequestStream(result)
                 End Using
             End If
+            ' The upload did not start: the caller is told.
+            Throw
         End Try
     End Sub
 
@@ -94,12 +96,15 @@ Public Class ScmTransmit
                 ' Write the data to the stream connected to the server.
                 requestStream.Write(fileData, 0, fileLength)
             Catch ex As Exception
+                ' A local file that cannot be read fails the upload too (logged below).
+                Throw
             Finally
                 If localFile IsNot Nothing Then
                     localFile.Close()
                 End If
             End Try
         Catch ex As Exception
+            logput("FTP送信に失敗しました。" & transferState.fileName & " " & ex.Message)
         Finally
             ' Closing the request stream ends the data sent for the upload.
             If requestStream IsNot Nothing Then

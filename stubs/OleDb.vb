@@ -4,7 +4,8 @@
 ' opened as an SQLite file through Mono.Data.Sqlite, and the Jet SQL that the program sends is
 ' turned into SQLite: SELECT TOP n, #yyyy/M/d [H:mm:ss]# date literals and
 ' Format(column,"yyyy/mm/dd"). Dates are kept as 'yyyy-MM-dd HH:mm:ss' text in DATETIME columns,
-' so they compare as Jet compares them and come back as DateTime.
+' so they compare as Jet compares them and come back as DateTime. Parameters are positional (?),
+' as with Jet, and a DateTime value is bound as that text.
 Imports System.Data.Common
 Imports System.Globalization
 Imports System.Text.RegularExpressions
@@ -90,14 +91,37 @@ Namespace Global.System.Data.OleDb
 
         Public Property Connection As OleDbConnection
         Public Property CommandText As String
+        Public ReadOnly Property Parameters As New OleDbParameterCollection
 
         Public Function ExecuteNonQuery() As Integer
-            Using cmd As New SqliteCommand(OleDbConnection.ToSqlite(CommandText), Connection.Sqlite)
+            Using cmd As SqliteCommand = ToSqliteCommand()
                 Return cmd.ExecuteNonQuery()
             End Using
         End Function
 
+        Friend Function ToSqliteCommand() As SqliteCommand
+            Dim cmd As New SqliteCommand(OleDbConnection.ToSqlite(CommandText), Connection.Sqlite)
+            For Each value As Object In Parameters.Values
+                If TypeOf value Is DateTime Then value = CDate(value).ToString("yyyy-MM-dd HH:mm:ss")
+                cmd.Parameters.Add(New SqliteParameter With {.Value = value})
+            Next
+            Return cmd
+        End Function
+
         Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
+    End Class
+
+    ' The values of the ? placeholders, in their order.
+    Public Class OleDbParameterCollection
+        Friend ReadOnly Values As New List(Of Object)
+
+        Public Sub AddWithValue(ByVal parameterName As String, ByVal value As Object)
+            Values.Add(value)
+        End Sub
+
+        Public Sub Clear()
+            Values.Clear()
         End Sub
     End Class
 
@@ -110,8 +134,16 @@ Namespace Global.System.Data.OleDb
             mAdapter = New SqliteDataAdapter(OleDbConnection.ToSqlite(selectCommandText), selectConnection.Sqlite)
         End Sub
 
+        Public Sub New(ByVal selectCommand As OleDbCommand)
+            mAdapter = New SqliteDataAdapter(selectCommand.ToSqliteCommand())
+        End Sub
+
         Public Function Fill(ByVal dataSet As DataSet) As Integer
             Return mAdapter.Fill(dataSet)
+        End Function
+
+        Public Function Fill(ByVal dataTable As DataTable) As Integer
+            Return mAdapter.Fill(dataTable)
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose

@@ -1,5 +1,6 @@
 Imports System.IO
 Imports System.Net.Sockets
+Imports System.Threading
 Imports Ionic.Zip
 
 Public Class FormTests
@@ -88,14 +89,38 @@ Public Class FormTests
         Assert.True(visible)
     End Sub
 
-    <Fact> Public Sub RemoteRequest_FromTheVotingSystemStartsTheManualSend()
-        LoadForm1("remote")
-        Dim caller = Process.Start(New ProcessStartInfo("mono", "RemoteCaller.exe localhost") With {.WorkingDirectory = Bin, .UseShellExecute = False})
+    Private Shared Function CallRemote(host As String) As Integer
+        Dim caller = Process.Start(New ProcessStartInfo("mono", "RemoteCaller.exe " & host) With {.WorkingDirectory = Bin, .UseShellExecute = False})
         Assert.True(caller.WaitForExit(30000))
-        Assert.Equal(0, caller.ExitCode)
+        Return caller.ExitCode
+    End Function
+
+    <Fact> Public Sub RemoteRequest_FromTheVotingSystemStartsTheManualSend_OnlyFromThisMachine()
+        LoadForm1("remote")
+        Dim lan = Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces().Single(Function(n) n.Name = tblNetworkName(1)).GetIPProperties().UnicastAddresses.
+            First(Function(a) a.Address.AddressFamily = AddressFamily.InterNetwork).Address
+        Assert.NotEqual(0, CallRemote(lan.ToString()))
+        Thread.Sleep(500)
+        Assert.DoesNotContain("手動送信メニューが押されました。", LogText())
+        Assert.Equal(0, CallRemote("127.0.0.1"))
         Assert.True(WaitFor(AddressOf Received), LogText())
         Assert.Contains("手動送信メニューが押されました。", LogText())
         Assert.EndsWith("1.zip", Directory.GetFiles(FtpFolder("send")).Single())
+    End Sub
+
+    ' ScmTransmit's upload: a refused login and a local file that cannot be read are logged as failures.
+    <Fact> Public Sub FtpTransmitPut_LogsARefusedLoginAndAnUnreadableLocalFile()
+        Prepare("put")
+        Dim local = Path.Combine(SiteDir, "put.zip")
+        File.WriteAllText(local, "data")
+        gFtp.Address = "127.0.0.1"
+        gFtp.User = "synchro"
+        gFtp.Password = "wrong"
+        instScmTransmit.ftpTransmit_Put("/" & FtpDir & "/send/a.zip", local)
+        Assert.True(WaitFor(Function() LogText().Contains("FTP送信に失敗しました。" & local & " ")), LogText())
+        gFtp.Password = "synchro"
+        instScmTransmit.ftpTransmit_Put("/" & FtpDir & "/send/b.zip", local & ".missing")
+        Assert.True(WaitFor(Function() LogText().Contains("FTP送信に失敗しました。" & local & ".missing")), LogText())
     End Sub
 
     <Fact> Public Sub PingRetry_RunsTheVpnBatchAfterTheRetriesAndSchedulesTheNextTry()
@@ -117,6 +142,33 @@ Public Class FormTests
             Ui(Sub() f.TimerTransmit.Enabled = False)
             File.Delete(bat)
         End Try
+    End Sub
+
+    ' A retry whose ping answers: a failed send skips the receive; in wireless mode the adapter goes off after the receive.
+    <Fact> Public Sub PingRetry_ThatAnswers_ReceivesOnlyAfterASend_AndSwitchesTheAdapterOffAfterTheReceive()
+        LoadForm1("retry-ok")
+        Dim f = Form1()
+        Dim retry = Sub()
+                        iPingRetryCnt = 4
+                        Ui(Sub() f.GetType().GetMethod("PingIntevalTimer_Tick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f.PingIntevalTimer, EventArgs.Empty}))
+                    End Sub
+        File.WriteAllText(Path.Combine(FtpFolder("rcv"), "0019999.zip"), "")
+        strAdrSend = "127.0.0.1/" & FtpDir & "/missing"
+        retry()
+        Assert.Contains("FTP送信: 送信失敗", LogText())
+        Thread.Sleep(500)
+        Assert.DoesNotContain("FTP受信開始", LogText())
+        Assert.True(File.Exists(Path.Combine(FtpFolder("rcv"), "0019999.zip")))
+        Dim netsh = Path.Combine(SiteDir, "netsh.log")
+        Environment.SetEnvironmentVariable("NETSH_LOG", netsh)
+        intSentaku = 1
+        curNetworkName = tblNetworkName(1)
+        strAdrSend = "127.0.0.1/" & FtpDir & "/send"
+        retry()
+        Assert.True(WaitFor(AddressOf Received), LogText())
+        Assert.True(WaitFor(Function() File.Exists(netsh)))
+        Thread.Sleep(500)
+        Assert.Equal({curNetworkName & " disabled"}, File.ReadAllLines(netsh))
     End Sub
 
     <Fact> Public Sub WirelessMode_DisablesTheAdapterAfterTheCheck_EnablesItForASend_AndDisablesItAfter()
@@ -141,6 +193,12 @@ Public Class FormTests
         Assert.Equal({name & " disabled", name & " enabled", name & " disabled"}, File.ReadAllLines(netsh))
         Assert.True(getIPEnabledNetworkAdapter(tblNetworkAdapter(1)))
         Assert.False(getIPEnabledNetworkAdapter("no-such-adapter"))
+        ' an adapter that never gets an address: the wait for it ends after the retry interval
+        curNetworkAdapter = "no-such-adapter"
+        intFtpRetryInterval = 500
+        Dim waiter As New Thread(AddressOf f.enableNetworkAdapter) With {.IsBackground = True}
+        waiter.Start()
+        Assert.True(waiter.Join(20000))
     End Sub
 
 End Class

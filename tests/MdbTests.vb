@@ -26,17 +26,24 @@ Public Class MdbTests
         Prepare("apply")
         Dim f = Form1()
         DwnFullFileName = Path.Combine(WorkDir, "0019999.zip")
-        File.WriteAllLines(Path.Combine(WorkDir, "0019999.csv"), {
-            CsvRow(1004, "1", "更新", Date.Now),
-            CsvRow(1007, "1", "追加", Date.Now),
+        Dim csv = Path.Combine(WorkDir, "0019999.csv")
+        File.WriteAllLines(csv, {
+            CsvRow(1001, "7", "未送信へ", Date.Now),
+            CsvRow(1004, "1", "O'Hara 更新", Date.Now),
+            CsvRow(1007, "1", "D'Arcy 追加", Date.Now),
             CsvRow(1002, "1", "不整合", Date.Now),
             CsvRow(1003, "7", "後で変更", Date.Now.AddMinutes(-90))})
         Assert.True(CallPrivate(f, "当日投票ＭＤＢ更新"))
         Dim place = Function(no As Integer) Query("SELECT 投票場所 FROM 投票情報 WHERE 個人番号 = @p0;", no).Rows(0)(0).ToString()
-        Assert.Equal("更新", place(1004))
-        Assert.Equal("追加", place(1007))
+        Assert.Equal("未送信へ", place(1001))
+        Assert.Equal("O'Hara 更新", place(1004))
+        Assert.Equal("D'Arcy 追加", place(1007))
         Assert.Equal("第一投票所", place(1002))
         Assert.Equal("", place(1003))
         Assert.Contains("当日投票ＭＤＢ・不整合1002", LogText())
+        ' a short line fails the update, and the CSV is not left open
+        File.WriteAllLines(csv, {"1004,1"})
+        Assert.False(CallPrivate(f, "当日投票ＭＤＢ更新"))
+        File.Open(csv, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Dispose()
     End Sub
 End Class

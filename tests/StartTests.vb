@@ -37,5 +37,8 @@ Public Class StartTests
         clsMDB.OpenConnection(MdbPath)
         Assert.True(執行日取得())
         Assert.Equal("2026/01/05", strVotingDay)
+        Query("DELETE FROM 選挙情報;")
+        Assert.False(執行日取得())
+        Assert.Equal("2026/01/05", strVotingDay)
     End Sub
 End Class
