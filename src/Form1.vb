@@ -1433,8 +1433,9 @@ Public Class Form1
                 MySql = MySql & " AND (取消日時 IS NULL OR Format(取消日時,""yyyy/mm/dd"") = #" & strCurrentDate & "#);"
                 Command.CommandText = MySql
                 mDataTable = New DataTable
-                Dim oleDta As New OleDbDataAdapter(Command)
-                oleDta.Fill(mDataTable)
+                Using oleDta As New OleDbDataAdapter(Command)
+                    oleDta.Fill(mDataTable)
+                End Using
 
                 ' 個人番号、名簿区分、執行日、選挙ID、処理IDの一致する投票情報レコードは1件なはず。
                 ' 行が見つかった場合
