@@ -4,9 +4,9 @@ Imports System.Threading
 Imports Ionic.Zip
 
 Public Class FormTests
-    ' One tick of TimerTransmit
-    Private Shared Sub Tick(f As SynchroClient.Form1)
-        Ui(Sub() f.GetType().GetMethod("TimerTransmit_Tick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f.TimerTransmit, EventArgs.Empty}))
+    ' One tick of a timer's handler: TimerTransmit's, or the one named
+    Private Shared Sub Tick(f As SynchroClient.Form1, Optional handler As String = "TimerTransmit_Tick")
+        Ui(Sub() f.GetType().GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {Nothing, EventArgs.Empty}))
     End Sub
 
     Private Shared Function Received() As Boolean
@@ -150,7 +150,7 @@ Public Class FormTests
         Dim f = Form1()
         Dim retry = Sub()
                         iPingRetryCnt = 4
-                        Ui(Sub() f.GetType().GetMethod("PingIntevalTimer_Tick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f.PingIntevalTimer, EventArgs.Empty}))
+                        Tick(f, "PingIntevalTimer_Tick")
                     End Sub
         File.WriteAllText(Path.Combine(FtpFolder("rcv"), "0019999.zip"), "")
         strAdrSend = "127.0.0.1/" & FtpDir & "/missing"
