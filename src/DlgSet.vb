@@ -320,7 +320,7 @@ Public Class DlgSet
 
     End Function
 
-    Private Sub Cancel_Button_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Cancel_Button.Click
+    Private Sub Cancel_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Cancel_Button.Click
         ' Only a No answer keeps the dialog open.
         If System.Windows.Forms.DialogResult.No = MessageBox.Show("設定をキャンセルしますか？", "ネットワーク設定", MessageBoxButtons.YesNo, MessageBoxIcon.Question) Then 'No選択がキャンセルされた場合 by 2020.6.18
             Exit Sub
@@ -363,14 +363,14 @@ Public Class DlgSet
             s_mdb = New Data.OleDb.OleDbConnectionStringBuilder(c.ConnectionString)
 
             ' 当日投票システムを参照するためDB設定を取得
-            dataSourceMDBB = s_mdb.DataSource
+            dataSourceMDB = s_mdb.DataSource
 
             ' DB接続
             clsMDB = New clsOperateMDB
 
             ' If the database cannot be opened, the tray icon is disposed and bSystemEndFlg is
             ' set, but this dialog stays open.
-            bRet = clsMDB.OpenConnection(dataSourceMDBB)
+            bRet = clsMDB.OpenConnection(dataSourceMDB)
             If bRet = False Then
                 logput("当日投票システムＭＤＢが見つかりませんでした")
                 ' タスクトレイ終了

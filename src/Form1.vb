@@ -22,11 +22,11 @@ Public Class Form1
     Public timerBallon As New System.Timers.Timer
     Public strCSVFileName As String = String.Empty
     Public strZIPFileName As String = String.Empty
-    Private WithEvents obj1 As New app436Class.ServiceClass
+    Private WithEvents remoteService As New app436Class.ServiceClass
 
     Public Sub New()
         InitializeComponent()
-        AddHandler obj1.CallClient, AddressOf SendFromCalvoLin
+        AddHandler remoteService.CallClient, AddressOf SendFromCalvoLin
     End Sub
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -638,10 +638,10 @@ Public Class Form1
 
         connAppName = appConfig.ConnectionStrings.ConnectionStrings("ConnectMdb") ' as per app.config
         Dim myConBuilder As New OleDbConnectionStringBuilder(connAppName.ConnectionString)
-        dataSourceMDBB = myConBuilder.DataSource
+        dataSourceMDB = myConBuilder.DataSource
         '当日投票システムＭＤＢをOpenする。
         clsMDB = New clsOperateMDB
-        bRet = clsMDB.OpenConnection(dataSourceMDBB)
+        bRet = clsMDB.OpenConnection(dataSourceMDB)
         If bRet = False Then
             logMsg = "当日投票システムＭＤＢが見つかりません。"
             logput(logMsg)
@@ -927,14 +927,14 @@ Public Class Form1
             If bRet = True Then
                 System.IO.File.Delete(strZIPFileName)
                 '2020/09 CSV ファイルはcsvbackupフォルダに移動
-                Dim cvsFolder As String = myWorkPlace & "\csvbackup\"
+                Dim csvFolder As String = myWorkPlace & "\csvbackup\"
 
-                If System.IO.Directory.Exists(cvsFolder) Then
+                If System.IO.Directory.Exists(csvFolder) Then
 
                 Else
-                    System.IO.Directory.CreateDirectory(cvsFolder)
+                    System.IO.Directory.CreateDirectory(csvFolder)
                 End If
-                Dim aName As String = cvsFolder & CsvFileName
+                Dim aName As String = csvFolder & CsvFileName
                 System.IO.File.Move(strCSVFileName, aName)
 
             End If
@@ -963,7 +963,7 @@ Public Class Form1
         Command = New OleDbCommand
         Try
             cnsDB = New clsOperateMDB
-            cnsDB.OpenConnection(dataSourceMDBB)
+            cnsDB.OpenConnection(dataSourceMDB)
 
             Command.Connection = cnsDB.mConnection
 
@@ -971,7 +971,7 @@ Public Class Form1
                 MySql = "UPDATE 投票情報 SET 送信日時 = " & sqlValtxDate
                 MySql = MySql & " WHERE 個人番号 = " & CStr(IDNumberList(recNum)) & " AND 名簿区分 = '" & str名簿区分(recNum)
                 MySql = MySql & "' AND 執行日 = " & GetSqlDayValue(strVotingDay, True)
-                MySql = MySql & " AND 選挙ID = " & CStr(CInt(str選挙ID(recNum)))
+                MySql = MySql & " AND 選挙ID = " & CStr(CInt(int選挙ID(recNum)))
                 MySql = MySql & " AND (送信日時 IS NULL OR ((送信日時 IS NOT NULL AND 変更日時 IS NOT NULL) AND (変更日時 > 送信日時)));"
                 Command.CommandText = MySql
                 rowsAffected = rowsAffected + Command.ExecuteNonQuery()
@@ -1388,7 +1388,7 @@ Public Class Form1
     Private Function 当日投票ＭＤＢ更新() As Boolean
         Dim rowsAffected As Integer
         Dim strMsg As String
-        Dim strSys投票状態 As Integer
+        Dim intSys投票状態 As Integer
         Dim sr As StreamReader = Nothing
         Dim txtline As String
         Dim strArray() As String
@@ -1398,7 +1398,7 @@ Public Class Form1
         Dim bt As Boolean = False
         Dim strCurrentDate As String
         Dim dateSystem As DateTime
-        Dim datUnused As DateTime
+        Dim dateChanged As DateTime
         Dim compare As Integer
         strCurrentDate = DateTime.Now.ToString("d")  '　2014/7/12
         CsvFileName = IO.Path.ChangeExtension(DwnFullFileName, "csv")
@@ -1412,7 +1412,7 @@ Public Class Form1
         Command = New OleDbCommand
         Try
             cnsDB = New clsOperateMDB
-            cnsDB.OpenConnection(dataSourceMDBB)
+            cnsDB.OpenConnection(dataSourceMDB)
             Command.Connection = cnsDB.mConnection
 
             sr = New StreamReader(CsvFileName, System.Text.Encoding.Default)
@@ -1441,13 +1441,13 @@ Public Class Form1
                 ' 行が見つかった場合
                 If mDataTable.Rows.Count = 1 Then
                     If mDataTable.Rows(0).Item("投票状態").ToString.Length = 0 Then
-                        strSys投票状態 = 0
+                        intSys投票状態 = 0
                     Else
-                        strSys投票状態 = CInt(mDataTable.Rows(0).Item("投票状態"))
+                        intSys投票状態 = CInt(mDataTable.Rows(0).Item("投票状態"))
                     End If
                     Select Case CInt(strArray(7))
                         Case 1, 8 '交付
-                            Select Case strSys投票状態
+                            Select Case intSys投票状態
                                 Case 0, 2, 3, 6, 7
                                     logput("当日投票ＭＤＢ・不整合" & strArray(0))
                                     bolError = True '2015/12/11
@@ -1459,7 +1459,7 @@ Public Class Form1
                                     Continue Do
                             End Select
                         Case 2, 9 '委任
-                            Select Case strSys投票状態
+                            Select Case intSys投票状態
                                 Case 0, 3, 6, 7
                                     logput("当日投票ＭＤＢ・不整合。" & strArray(0))
                                     bolError = True '2015/12/11
@@ -1471,7 +1471,7 @@ Public Class Form1
                                     Continue Do
                             End Select
                         Case 3 ' RET
-                            Select Case strSys投票状態
+                            Select Case intSys投票状態
                                 Case 0, 2, 6
                                     logput("当日投票ＭＤＢ・不整合。" & strArray(0))
                                     bolError = True '2015/12/11
@@ -1483,7 +1483,7 @@ Public Class Form1
                                     Continue Do
                             End Select
                         Case 6 '手帰
-                            Select Case strSys投票状態
+                            Select Case intSys投票状態
                                 Case 0, 1, 2, 3, 7
                                     logput("当日投票ＭＤＢ・不整合。" & strArray(0))
                                     bolError = True '2015/12/11
@@ -1495,7 +1495,7 @@ Public Class Form1
                                     Continue Do
                             End Select
                         Case 7 '取消
-                            Select Case strSys投票状態
+                            Select Case intSys投票状態
                                 Case 0, 1, 3, 7
                                 Case 2, 6
                                     logput("当日投票ＭＤＢ・不整合。" & strArray(0))
@@ -1508,21 +1508,21 @@ Public Class Form1
                             End Select
 
                     End Select
-                    Dim stCsvSend送信日時 = mDataTable.Rows(0).Item("送信日時").ToString
-                    Dim stCsvChg変更日時 = mDataTable.Rows(0).Item("変更日時").ToString
-                    dateSystem = If(stCsvSend送信日時.Length > 0, DateTime.Parse(stCsvSend送信日時), New DateTime)
-                    datUnused = New DateTime
+                    Dim stSys送信日時 = mDataTable.Rows(0).Item("送信日時").ToString
+                    Dim stSys変更日時 = mDataTable.Rows(0).Item("変更日時").ToString
+                    dateSystem = If(stSys送信日時.Length > 0, DateTime.Parse(stSys送信日時), New DateTime)
+                    dateChanged = New DateTime
 
-                    If stCsvChg変更日時.Length > 0 Then
-                        datUnused = DateTime.Parse(stCsvChg変更日時)
+                    If stSys変更日時.Length > 0 Then
+                        dateChanged = DateTime.Parse(stSys変更日時)
                     End If
-                    Dim datTripDateTime As DateTime = DateTime.Parse(strArray(53))
-                    compare = System.DateTime.Compare(datTripDateTime, dateSystem)
+                    Dim datCsv送信日時 As DateTime = DateTime.Parse(strArray(53))
+                    compare = System.DateTime.Compare(datCsv送信日時, dateSystem)
                     Select Case compare
                         Case Is >= 0   '「CSVの送信日時」 >= レコードの送信日時
                             'レコードの変更日時が存在する場合
-                            If datUnused <> Nothing Then
-                                compare = System.DateTime.Compare(datTripDateTime, datUnused)
+                            If dateChanged <> Nothing Then
+                                compare = System.DateTime.Compare(datCsv送信日時, dateChanged)
                                 If compare < 0 Then
                                     Continue Do   'レコードの変更日時がCSVの送信日時より新しい場合は更新しない
                                 End If
@@ -2298,7 +2298,7 @@ Public Class Form1
 
             '   ローカルオブジェクトの参照渡し
             Dim ref As System.Runtime.Remoting.ObjRef = _
-                   System.Runtime.Remoting.RemotingServices.Marshal(obj1, "synchro")
+                   System.Runtime.Remoting.RemotingServices.Marshal(remoteService, "synchro")
 
             'ＨTTP チャンネルの受信を開始する
             chanel.StartListening(Nothing)

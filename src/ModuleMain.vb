@@ -17,7 +17,7 @@ Module ModuleMain
     Public bSystemEndFlg As Boolean
     Public gDlgSetFocusId As Int16
     Public str名簿区分() As String
-    Public str選挙ID() As Int16
+    Public int選挙ID() As Int16
     Public strAdrPing As String
     Public strJusinAdrPing As String
     Public strPingInterval As String
@@ -77,7 +77,7 @@ Module ModuleMain
     Public executDay As Date  'システム動作日付
     Public dtTxDateTime As Date   '送信時刻
     Public clsMDB As clsOperateMDB
-    Public dataSourceMDBB As String
+    Public dataSourceMDB As String
     Public mDatabase As clsOperateMDB
     Public mDataTable As New DataTable
 
@@ -149,7 +149,7 @@ Module ModuleMain
         Cursor.Current = Cursors.WaitCursor
         instScmTransmit = New ScmTransmit()
 
-        Dim iRet As Boolean
+        Dim bRet As Boolean
         Dim procName As String
 
         procName = Process.GetCurrentProcess.ProcessName
@@ -267,11 +267,11 @@ Module ModuleMain
 
         strteraConfig = config.AppSettings.Settings("SolrorenConfig").Value
 
-        iRet = checkSetData() ' 必要な設定がすべて存在するか確認する
+        bRet = checkSetData() ' 必要な設定がすべて存在するか確認する
 
         ' Any missing setting opens the dialog. Cancel ends the program, and after OK every value
         ' is read again from config.
-        If iRet = False Then
+        If bRet = False Then
             ' 必要な設定が一つでも存在しない場合、パターン設定ダイアログ表示
             If System.Windows.Forms.DialogResult.OK = DlgSet.ShowDialog() Then
                 If bSystemEndFlg = True Then
@@ -365,10 +365,10 @@ Module ModuleMain
         ' system's config, so that entry must exist.
         Dim CSet As ConnectionStringSettings = config1.ConnectionStrings.ConnectionStrings("ConnectMdb")
         Dim Builder As New System.Data.OleDb.OleDbConnectionStringBuilder(CSet.ConnectionString)
-        dataSourceMDBB = Builder.DataSource
+        dataSourceMDB = Builder.DataSource
         clsMDB = New clsOperateMDB
-        iRet = clsMDB.OpenConnection(dataSourceMDBB)
-        If iRet = False Then
+        bRet = clsMDB.OpenConnection(dataSourceMDB)
+        If bRet = False Then
             logput("当日投票システムＭＤＢアクセス出来ませんでした。")
             MessageBox.Show("当日投票システムのＭＤＢにアクセス出来ませんでした。" & vbCrLf & _
                             "当日投票システムの接続設定でＭＤＢのパスを設定し直して下さい。" & vbCrLf & _
@@ -419,11 +419,11 @@ Module ModuleMain
     ''' Unlike chkDbKindFromSolrorenT, this lets exceptions from reading the file or from a missing
     ''' DbKind key reach the caller.
     ''' </summary>
-    Function getDbKindFromSolrorenT(ByVal pStrDbKind As String) As String
+    Function getDbKindFromSolrorenT(ByVal pStrConfigFile As String) As String
         Dim strDbKindCheck As String
 
         Dim ftm As New ExeConfigurationFileMap
-        ftm.ExeConfigFilename = pStrDbKind
+        ftm.ExeConfigFilename = pStrConfigFile
         Dim config1 As Configuration = ConfigurationManager.OpenMappedExeConfiguration( _
                                     ftm, _
                                     ConfigurationUserLevel.None)
@@ -438,12 +438,12 @@ Module ModuleMain
     ''' Returns "0" for MDB, "1" for any other kind, and "-1" when the file cannot be read or the
     ''' key is missing. The result type is String, so callers get these numbers as text.
     ''' </summary>
-    Function chkDbKindFromSolrorenT(ByVal pStrDbKind As String) As String
+    Function chkDbKindFromSolrorenT(ByVal pStrConfigFile As String) As String
         Dim config1 As Configuration
         Dim ftm As New ExeConfigurationFileMap
         Try
 
-            ftm.ExeConfigFilename = pStrDbKind
+            ftm.ExeConfigFilename = pStrConfigFile
             config1 = ConfigurationManager.OpenMappedExeConfiguration( _
                                         ftm, _
                                         ConfigurationUserLevel.None)
@@ -538,7 +538,7 @@ Module ModuleMain
         Return True
     End Function
 
-    Public Function getIPEnabledNetworkAdapter(ByVal pApapterName) As Boolean
+    Public Function getIPEnabledNetworkAdapter(ByVal pAdapterName) As Boolean
         Dim Wmi As String = "SELECT * FROM Win32_NetworkAdapterConfiguration"
         Dim Search As New ManagementObjectSearcher(Wmi)
         Dim Result As ManagementObjectCollection = Search.Get
@@ -550,7 +550,7 @@ Module ModuleMain
 
             ' A match at position 0 is not counted, so the name must occur after the start of
             ' Caption. The loop stops at the first IP-enabled match.
-            If s.IndexOf(pApapterName) > 0 Then
+            If s.IndexOf(pAdapterName) > 0 Then
                 If CBool(NA("IPEnabled")) = True Then
                     retVal = True
                     Exit For
@@ -563,8 +563,8 @@ Module ModuleMain
 
     Public Function 執行日取得() As Boolean
         Dim i As Int16
-        Dim E As DateTime() = Nothing
-        ReDim E(-1)
+        Dim votingDays As DateTime() = Nothing
+        ReDim votingDays(-1)
 
         Dim MySql As String
         Dim vday As String
@@ -578,15 +578,15 @@ Module ModuleMain
             If mDataTable.Rows.Count = 1 Then
                 strVotingDay = mDataTable.Rows(0).Item("執行日")
             Else
-                ReDim E(mDataTable.Rows.Count - 1)
+                ReDim votingDays(mDataTable.Rows.Count - 1)
 
                 '執行日をソートする
                 For i = 0 To mDataTable.Rows.Count - 1
                     vday = mDataTable.Rows(i).Item("執行日")
-                    E(i) = DateTime.Parse(vday)
+                    votingDays(i) = DateTime.Parse(vday)
                 Next
-                Array.Sort(E)
-                strVotingDay = E(0)
+                Array.Sort(votingDays)
+                strVotingDay = votingDays(0)
             End If
             Return True
         End If

@@ -135,7 +135,7 @@ Public Class ScmTransmit
         ' ReDim to -1 leaves the arrays empty before refilling.
         ReDim IDNumberList(-1)
         ReDim str名簿区分(-1)
-        ReDim str選挙ID(-1)
+        ReDim int選挙ID(-1)
 
         For y = 0 To pDt.Rows().Count() - 1
 
@@ -144,8 +144,8 @@ Public Class ScmTransmit
             IDNumberList(TotalCount) = pDt.Rows(y)("個人番号")
             ReDim Preserve str名簿区分(TotalCount)
             str名簿区分(TotalCount) = pDt.Rows(y)("名簿区分")
-            ReDim Preserve str選挙ID(TotalCount)
-            str選挙ID(TotalCount) = pDt.Rows(y)("選挙ID")
+            ReDim Preserve int選挙ID(TotalCount)
+            int選挙ID(TotalCount) = pDt.Rows(y)("選挙ID")
 
             Columns = ""
 

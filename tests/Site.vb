@@ -158,7 +158,7 @@ Friend Module Site
         Dim map As New ExeConfigurationFileMap With {.ExeConfigFilename = WriteConfig(SiteDir, Settings())}
         config = ConfigurationManager.OpenMappedExeConfiguration(map, ConfigurationUserLevel.None)
         strteraConfig = Path.Combine(SiteDir, "voting-system.config")
-        dataSourceMDBB = MdbPath
+        dataSourceMDB = MdbPath
         clsMDB = New clsOperateMDB
         clsMDB.OpenConnection(MdbPath)
         執行日取得()
