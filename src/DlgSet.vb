@@ -19,7 +19,7 @@ Public Class DlgSet
         If cmbNetworkAdapter.Items.Count <= 0 Then
             cmbNetworkAdapter.Items.Add("未選択")
             For i = 1 To UBound(tblNetworkAdapter)
-                cmbNetworkAdapter.Items.Add((tblNetworkAdapter(i)))
+                cmbNetworkAdapter.Items.Add(tblNetworkAdapter(i))
             Next
         End If
         '新しい方法 by 2020.6.18
@@ -27,7 +27,7 @@ Public Class DlgSet
         Select Case intSentaku
             ' intSentaku 0 shows "未選択" (item 0), and -1 leaves the selection empty.
             Case 0 'VBでアクセス不可（ハードステータスオフかケーブルが接続されれいない
-                cmbNetworkAdapter.Text = cmbNetworkAdapter.GetItemText((cmbNetworkAdapter.Items(0)))
+                cmbNetworkAdapter.Text = cmbNetworkAdapter.GetItemText(cmbNetworkAdapter.Items(0))
             Case -1 'VBでアクセス可だけど手動で無効にしているケース
                 cmbNetworkAdapter.Text = String.Empty
             Case Else
@@ -66,7 +66,6 @@ Public Class DlgSet
     End Sub
 
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
-        Dim Address As IPAddress
         Dim ErrFlg As Boolean
         Dim bln As Boolean
         Dim strIntData As String = System.String.Empty
@@ -74,7 +73,6 @@ Public Class DlgSet
         Dim curSentaku As Integer 'VBでアクセス可能なネットワークアダプタの選択（どちらかと言うと設定画面が最終結果でいいんだけど・・・ by 2020.6.18
         '初期化
         ErrFlg = False
-        Address = Nothing
 
         ' ビジーならキャンセル
         If bBusyFlag Then
@@ -88,7 +86,6 @@ Public Class DlgSet
         '■ネットワークアドレス
         curSentaku = cmbNetworkAdapter.SelectedIndex
 
-        Dim enmSelected As Integer
         Select Case curSentaku
             Case 0 ' 未選択
 
@@ -119,13 +116,12 @@ Public Class DlgSet
 
                 ' This is valid only while combo index i matches table index i, as set up in
                 ' DlgSet_Load.
-                enmSelected = curSentaku
                 config.AppSettings.Settings("NetworkSentaku").Value = "1"
 
                 If UBound(tblNetworkName) >= 0 Then
-                    config.AppSettings.Settings("NetworkName").Value = tblNetworkName(enmSelected)
-                    config.AppSettings.Settings("NetworkAdapter").Value = tblNetworkAdapter(enmSelected)
-                    curNetworkAdapter = tblNetworkAdapter(enmSelected)
+                    config.AppSettings.Settings("NetworkName").Value = tblNetworkName(curSentaku)
+                    config.AppSettings.Settings("NetworkAdapter").Value = tblNetworkAdapter(curSentaku)
+                    curNetworkAdapter = tblNetworkAdapter(curSentaku)
                 Else
                     MessageBox.Show(Me, "有効なネットワークアダプターが選択されていません。" & vbCrLf & _
                                     "「未選択」を選んで登録するか、" & vbCrLf & _
@@ -303,7 +299,6 @@ Public Class DlgSet
     End Sub
 
     Private Function ChkIPadr(ByRef pstrIPadr As String) As Boolean
-        Dim Address As IPAddress = Nothing
         Dim iNo As Integer
 
         iNo = pstrIPadr.IndexOf("\") ' インデックスを調べる

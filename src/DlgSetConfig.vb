@@ -48,7 +48,7 @@ Public Class DlgSetConfig
 
         If File.Exists(txtConfig.Text) Then
             'コンフィグ内容をチェックする
-            Select Case CInt(chkDbKindFromSolrorenT(txtConfig.Text))
+            Select Case chkDbKindFromSolrorenT(txtConfig.Text)
                 ' -1 means not a polling-day config, so nothing is saved and the dialog stays
                 ' open.
                 Case -1

@@ -108,7 +108,6 @@ Public Class Form1
     End Sub
     Private Function FTP送信テスト() As Boolean
         Dim bRet As Boolean
-        Dim bTestSuccess As Boolean = False
         config読出し()
         bRet = getIPEnabledNetworkAdapter(curNetworkAdapter)
 
@@ -146,8 +145,7 @@ Public Class Form1
             SwitchNetworkInterface(curNetworkName, False)
         End If
         dispBaloonWindow("ＦＴＰ送信テストは正常終了しました。", 0)
-        bTestSuccess = True
-        Return bTestSuccess
+        Return True
     End Function
     Public Sub deleteBallon()
         timerBallon.Enabled = False
@@ -348,12 +346,10 @@ Public Class Form1
     Private Function testFTPtx(ByRef pUpfile As String, pAdrID As Integer) As Boolean
         Dim ftpRequest As Net.FtpWebRequest
         Dim ftpResponse As Net.FtpWebResponse
-        Dim bReturn As Boolean
         Dim ftpUri As Uri = Nothing
 
         ftpRequest = Nothing
         ftpResponse = Nothing
-        bReturn = True
 
         If pAdrID = 0 Then
             ftpUri = New Uri("ftp://" & strAdrSend & "/" & "FTPtest.txt")
@@ -388,8 +384,7 @@ Public Class Form1
             intTXResponceCode = CInt(ftpResponse.StatusDescription.Substring(0, 3))
             ftpResponse.Close()
             If intTXResponceCode >= 421 Then
-                bReturn = False
-                Return bReturn
+                Return False
             End If
             If pAdrID = 0 Then
                 logput("（FTP送信テスト）送信先へのFTP送信テストに成功しました。")
@@ -401,8 +396,7 @@ Public Class Form1
             If ftpResponse IsNot Nothing Then
                 ftpResponse.Close()
             End If
-            bReturn = False
-            Return bReturn
+            Return False
         End Try
         Try ' delete txTest
             ftpRequest = System.Net.WebRequest.Create(ftpUri)
@@ -458,7 +452,7 @@ Public Class Form1
         End If
         If intSentaku > 0 Then    '　無線ネットワークの場合
             enableNetworkAdapter()  '　ネットワーク接続開始
-            iPingRetryCnt = Val(strPingRetryMax)
+            iPingRetryCnt = intPingRetryMax
             PingIntevalTimer.Interval = intFtpRetryInterval
             PingIntevalTimer.Enabled = True
             bRet = SyncroPingExec(strAdrPing)
@@ -486,7 +480,7 @@ Public Class Form1
                 TimerTransmit.Enabled = False
             End If
         Else                      '有線ネットワークの場合
-            iPingRetryCnt = Val(strPingRetryMax)
+            iPingRetryCnt = intPingRetryMax
             PingIntevalTimer.Interval = intFtpRetryInterval
             PingIntevalTimer.Enabled = True
             bRet = SyncroPingExec(strAdrPing)
@@ -953,7 +947,6 @@ Public Class Form1
         Dim cnsDB As clsOperateMDB = Nothing
         Dim Command As OleDbCommand
         Dim strMsg As String
-        Dim strCurrentDate As String = String.Empty
         Dim sqlValtxDate As String
         Dim bRet As Boolean = False
 
@@ -971,7 +964,7 @@ Public Class Form1
                 MySql = "UPDATE 投票情報 SET 送信日時 = " & sqlValtxDate
                 MySql = MySql & " WHERE 個人番号 = " & CStr(IDNumberList(recNum)) & " AND 名簿区分 = '" & str名簿区分(recNum)
                 MySql = MySql & "' AND 執行日 = " & GetSqlDayValue(strVotingDay, True)
-                MySql = MySql & " AND 選挙ID = " & CStr(CInt(int選挙ID(recNum)))
+                MySql = MySql & " AND 選挙ID = " & CStr(int選挙ID(recNum))
                 MySql = MySql & " AND (送信日時 IS NULL OR ((送信日時 IS NOT NULL AND 変更日時 IS NOT NULL) AND (変更日時 > 送信日時)));"
                 Command.CommandText = MySql
                 rowsAffected = rowsAffected + Command.ExecuteNonQuery()
@@ -1416,11 +1409,9 @@ Public Class Form1
             Command.Connection = cnsDB.mConnection
 
             sr = New StreamReader(CsvFileName, System.Text.Encoding.Default)
-            Dim strTripError As String = String.Empty '2015/12/11
 
             Do While sr.Peek() >= 0
                 txtline = sr.ReadLine()
-                ReDim strArray(-1)
                 strArray = txtline.Split(","c)
                 Command.Parameters.Clear()
                 'すでに送信日時が書かれている個人番号のみ比較対象にする
@@ -2297,8 +2288,7 @@ Public Class Form1
             ChannelServices.RegisterChannel(chanel, False)
 
             '   ローカルオブジェクトの参照渡し
-            Dim ref As System.Runtime.Remoting.ObjRef = _
-                   System.Runtime.Remoting.RemotingServices.Marshal(remoteService, "synchro")
+            System.Runtime.Remoting.RemotingServices.Marshal(remoteService, "synchro")
 
             'ＨTTP チャンネルの受信を開始する
             chanel.StartListening(Nothing)

@@ -123,7 +123,6 @@ Module ModuleMain
     Public bRetFTP送信 As Boolean = False
     Public objPing As Ping = Nothing
 
-    Public strPingRetryMax As String = "4"
     Public intPingRetryMax As Integer = 4
     Public intTXResponceCode As Integer = 0
     Public intRcvResponceCode As Integer = 0
@@ -435,10 +434,10 @@ Module ModuleMain
     End Function
 
     ''' <summary>
-    ''' Returns "0" for MDB, "1" for any other kind, and "-1" when the file cannot be read or the
-    ''' key is missing. The result type is String, so callers get these numbers as text.
+    ''' Returns 0 for MDB, 1 for any other kind, and -1 when the file cannot be read or the key is
+    ''' missing.
     ''' </summary>
-    Function chkDbKindFromSolrorenT(ByVal pStrConfigFile As String) As String
+    Function chkDbKindFromSolrorenT(ByVal pStrConfigFile As String) As Integer
         Dim config1 As Configuration
         Dim ftm As New ExeConfigurationFileMap
         Try
@@ -564,7 +563,6 @@ Module ModuleMain
     Public Function 執行日取得() As Boolean
         Dim i As Int16
         Dim votingDays As DateTime() = Nothing
-        ReDim votingDays(-1)
 
         Dim MySql As String
         Dim vday As String
@@ -572,7 +570,7 @@ Module ModuleMain
         '選挙情報から執行日を取得
         MySql = "SELECT 執行日 FROM 選挙情報;"
         mDataTable = clsMDB.GetData(MySql)
-        If mDataTable Is Nothing = False AndAlso mDataTable.Rows.Count > 0 Then
+        If mDataTable IsNot Nothing AndAlso mDataTable.Rows.Count > 0 Then
             ' A single row is used as stored. Several rows are parsed and sorted ascending, and
             ' the earliest date is used, turned back into text with the current culture.
             If mDataTable.Rows.Count = 1 Then
@@ -630,13 +628,9 @@ Module ModuleMain
         If File.Exists(logFileName) Then 'ファイルある
         Else    'ファイルなし
             Try
-                Try
-                    fs = File.Create(logFileName)
-                Finally
-                    If Not fs Is Nothing Then fs.Close()
-                End Try
+                fs = File.Create(logFileName)
             Finally
-                If Not fs Is Nothing Then CType(fs, IDisposable).Dispose()
+                If Not fs Is Nothing Then fs.Close()
             End Try
         End If
 
