@@ -17,7 +17,7 @@ Public Class DlgSet
         ' tblNetworkAdapter(i), starting at 1. OK_Button_Click relies on this by using
         ' SelectedIndex directly as the table index.
         If cmbNetworkAdapter.Items.Count <= 0 Then
-            cmbNetworkAdapter.Items.Add("未選択")
+            cmbNetworkAdapter.Items.Add(MISENTAKU)
             For i = 1 To UBound(tblNetworkAdapter)
                 cmbNetworkAdapter.Items.Add(tblNetworkAdapter(i))
             Next
@@ -76,7 +76,7 @@ Public Class DlgSet
 
         ' ビジーならキャンセル
         If bBusyFlag Then
-            Form1.dispBaloonWindow("ビジーなためキャンセルされました", 1)
+            Form1.dispBaloonWindow(errMsgBusyBallon, 1)
             Exit Sub
         End If
 

@@ -31,7 +31,7 @@ Public Class Form1
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim hMenu As IntPtr = GetSystemMenu(Me.Handle, 0)
-        RemoveMenu(hMenu, SC_CLOSE, 0)
+        RemoveMenu(hMenu, SC_CLOSE, MF_BYCOMMAND)
         AddHandler timerBallon.Elapsed, AddressOf deleteBallon
         timerBallon.SynchronizingObject = Me
         If UBound(tblNetworkAdapter) <= 0 Then
@@ -163,7 +163,7 @@ Public Class Form1
 
     Private Sub 設定ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles 設定ToolStripMenuItem.Click
         If bBusyFlag Then
-            dispBaloonWindow("ビジーなためキャンセルされました", 1)
+            dispBaloonWindow(errMsgBusyBallon, 1)
             Exit Sub
         End If
         TimerTransmit.Enabled = False
@@ -301,8 +301,8 @@ Public Class Form1
                 dispBaloonWindow("サーバー送信先への PING が通りませんでした。", 2)
                 Return 2
             Else
-                logput("自身への PING がＮＧ。IPアドレス = 127.0.0.1")
-                dispBaloonWindow("自端末への PING が通りませんでした。", 2)
+                logput(errMsgLoopbackPingLog)
+                dispBaloonWindow(errMsgLoopbackPingBloon, 2)
                 Return 1
             End If
         End If
@@ -315,8 +315,8 @@ Public Class Form1
                 dispBaloonWindow("サーバー受信元への PING が通りませんでした。", 2)
                 Return 3
             Else
-                logput("自身への PING がＮＧ。IPアドレス = 127.0.0.1")
-                dispBaloonWindow("自端末への PING が通りませんでした。", 2)
+                logput(errMsgLoopbackPingLog)
+                dispBaloonWindow(errMsgLoopbackPingBloon, 2)
                 Return 1
             End If
         End If
@@ -332,13 +332,13 @@ Public Class Form1
         bRet = testFTPtx(upFile, 0)
         If bRet = False Then
             logput("（FTP送信テスト）送信先へのアクセスがＮＧ！")
-            dispBaloonWindow("【送信先】へアクセスできませんでした。", 2)
+            dispBaloonWindow(errMsgTxBaloon, 2)
             Return 4
         End If
         bRet = testFTPtx(upFile, 1)
         If bRet = False Then
             logput("（FTP送信テスト）受信元へのアクセスがＮＧ！")
-            dispBaloonWindow("【受信元】へアクセスできませんでした。", 2)
+            dispBaloonWindow(strRcvErrMsg, 2)
             Return 5
         End If
         Return 0
@@ -516,14 +516,14 @@ Public Class Form1
             If reply.Status = IPStatus.Success Then
                 isUp = True
             Else
-                logput("サーバへPINGがＮＧ。" & reply.Status.ToString)
-                dispBaloonWindow("サーバへのPINGが通りませんでした。", 2)
+                logput(strPingErrMsg & reply.Status.ToString)
+                dispBaloonWindow(errMsgPingToServer, 2)
             End If
             Ping1.Dispose()
         Catch ex As Exception
-            Dim logMsg As String = "サーバへPINGがＮＧ。" & ex.Message
+            Dim logMsg As String = strPingErrMsg & ex.Message
             logput(logMsg)
-            dispBaloonWindow("サーバへのPINGが通りませんでした。", 2)
+            dispBaloonWindow(errMsgPingToServer, 2)
         End Try
         Return isUp
     End Function
@@ -595,9 +595,9 @@ Public Class Form1
         End If
         ' If the operation failed, log it and notify the user.
         If (Not (e.Error Is Nothing)) Then
-            Dim logMsg As String = "サーバへPINGがＮＧ。" & e.Error.Message
+            Dim logMsg As String = strPingErrMsg & e.Error.Message
             logput(logMsg)
-            dispBaloonWindow("サーバへのPINGが通りませんでした。", 2)
+            dispBaloonWindow(errMsgPingToServer, 2)
             Exit Sub
         End If
 
@@ -886,7 +886,7 @@ Public Class Form1
             End If
             strMsg = "送信先へのアクセスがＮＧ。" & ZipFileName & " " & ex.Message
             logput(strMsg)
-            dispBaloonWindow("【送信先】へアクセスできませんでした。", 2)
+            dispBaloonWindow(errMsgTxBaloon, 2)
         End Try
 
         Return bolReturn
@@ -1148,7 +1148,7 @@ Public Class Form1
             bBusyFlag = False       '受信スレッドから呼ばれた場合のシャットダウン
             strMsg = "（ファイル一覧取得）受信元へのアクセスがＮＧ。" & ex.Message
             logput(strMsg)
-            dispBaloonWindow("【受信元】へアクセスできませんでした。", 2)
+            dispBaloonWindow(strRcvErrMsg, 2)
             '無線利用なら待機中にネットワークを断にする。
             If intSentaku > 0 Then
                 SwitchNetworkInterface(curNetworkName, False)
@@ -1246,7 +1246,7 @@ Public Class Form1
             bBusyFlag = False       '受信スレッドから呼ばれた場合のシャットダウン
             strMsg = "受信元へのアクセスがＮＧ。" & DwnFileName
             logput(strMsg)
-            dispBaloonWindow("【受信元】へアクセスできませんでした。", 2)
+            dispBaloonWindow(strRcvErrMsg, 2)
             '無線利用なら待機中にネットワークを断にする。
             If intSentaku > 0 Then
                 SwitchNetworkInterface(curNetworkName, False)
@@ -1279,7 +1279,7 @@ Public Class Form1
             bBusyFlag = False       '受信スレッドから呼ばれた場合のシャットダウン
             strMsg = "（削除）受信元へのアクセスがＮＧ。" & DwnFileName
             logput(strMsg)
-            dispBaloonWindow("【受信元】へアクセスできませんでした。", 2)
+            dispBaloonWindow(strRcvErrMsg, 2)
             '無線利用なら待機中にネットワークを断にする。
             If intSentaku > 0 Then
                 SwitchNetworkInterface(curNetworkName, False)
@@ -1340,7 +1340,7 @@ Public Class Form1
             strMsg = "（退避）受信元へのアクセスがＮＧ。" & DwnFileName
 
             logput(strMsg)
-            dispBaloonWindow("【受信元】へアクセスできませんでした。", 2)
+            dispBaloonWindow(strRcvErrMsg, 2)
             '無線利用なら待機中にネットワークを断にする。
             If intSentaku > 0 Then
                 SwitchNetworkInterface(curNetworkName, False)
@@ -2136,7 +2136,7 @@ Public Class Form1
             Loop
             bt = True
             If bolError Then
-                dispBaloonWindow("受信した投票情報に不整合な投票情報が含まれています。" & vbCrLf & "詳細はログを確認して下さい。", 2)
+                dispBaloonWindow(errMsgInconsistent, 2)
             End If
             logput("当日投票ＭＤＢ更新に成功しました")
         Catch ex As Exception

@@ -165,11 +165,11 @@ Module ScmCommon
         Dim Value As String
 
         ' The buffer holds 255 characters, so longer INI values are cut short.
-        Temporary = New String(Chr(0), 255)
+        Temporary = New String(vbNullChar, 255)
         GetPrivateProfileString(Section, Entry, "", Temporary, Len(Temporary) + 1, dIniFilePath)
-        ' The API stops the value at the first Chr(0). A missing entry gives "", which is the
+        ' The API stops the value at the first vbNullChar. A missing entry gives "", which is the
         ' default passed in.
-        Value = Trim(Left(Temporary, InStr(Temporary, Chr(0), CompareMethod.Binary) - 1))
+        Value = Trim(Left(Temporary, InStr(Temporary, vbNullChar, CompareMethod.Binary) - 1))
         Return Value
 
     End Function
@@ -187,7 +187,7 @@ Module ScmCommon
 ErrorHandler:
         If Err.Number <> 0 Or Not ReadSystemDB Then
             If FlagShowError Then
-                ShowErrorMessage(ErrorPrompt, "", 48)
+                ShowErrorMessage(ErrorPrompt, "", MsgBoxStyle.Exclamation)
             End If
             ReadSystemDB = False
         End If
@@ -217,7 +217,7 @@ NextControl:
     End Sub
 
     'エラーメッセージ表示
-    Public Sub ShowErrorMessage(ByRef Prompt As String, Optional ByRef Title As String = "", Optional ByRef Icon As Integer = 48)
+    Public Sub ShowErrorMessage(ByRef Prompt As String, Optional ByRef Title As String = "", Optional ByRef Icon As Integer = MsgBoxStyle.Exclamation)
         Dim msg As String = Prompt
         ' When called from an error handler, the pending Err description is added below the
         ' prompt.
@@ -231,7 +231,7 @@ NextControl:
         If caption = "" Then
             caption = cAppTitle
         End If
-        ' Icon is added to OKOnly (0); the default 48 is the exclamation icon.
+        ' Icon is added to OKOnly (0); the default is the exclamation icon.
         MsgBox(msg, MsgBoxStyle.OKOnly + Icon, caption)
     End Sub
 

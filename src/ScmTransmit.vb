@@ -168,7 +168,7 @@ Public Class ScmTransmit
 
             ' Carriage returns and line feeds inside values are removed so each row stays on one
             ' line.
-            Columns = Columns.Replace(Chr(13), "").Replace(Chr(10), "")
+            Columns = Columns.Replace(vbCr, "").Replace(vbLf, "")
 
             If Right(Columns, 1) = "," Then
                 ' Len(vbTab) is 1, so this drops only the trailing comma; "a,b," becomes "a,b"
