@@ -178,10 +178,6 @@ Module ScmCommon
 
     'システムDBの読み込み
     Public Function ReadSystemDB(ByRef SqlString As String, ByRef Index As Short, ByRef ErrorPrompt As String, Optional ByRef FlagShowError As Boolean = True) As Boolean
-        On Error GoTo 0
-        On Error Resume Next
-        On Error GoTo 0
-        On Error GoTo 0
         ReadSystemDB = True
         On Error GoTo ErrorHandler
 ErrorHandler:

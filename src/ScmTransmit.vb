@@ -115,7 +115,7 @@ Public Class ScmTransmit
 
 #End Region
 
-#Region "Module.ModuleMain"
+#Region "共通関数"
     ''' <summary>
     ''' Writes each row of pDt as one CSV line to the already open file aFileNum, closes that file
     ''' and returns the row count. pDt must have the columns 個人番号, 名簿区分 and 選挙ID; they are copied in

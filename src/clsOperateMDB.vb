@@ -251,7 +251,7 @@ Public Class clsOperateMDB
             End If
 
         Catch ex As Exception
-            'エラー发生
+            'エラー発生
             mPropErrorMessage = ex.Message
             bolFunctionValue = False
 
